@@ -263,7 +263,7 @@ Public Class MainWnd
             ' Confidence stops updating once it reaches 100, so the bar keeps its last value below
             ' that.
             If WhatHasBeenDone.Confidence < 100 Then
-                SetProgressBar(ProgressBarConfidence, WhatHasBeenDone.Confidence)
+                SetProgressBar(ProgressBarConfidence, WhatHasBeenDone.Confidence / 100)
             End If
         End SyncLock
     End Sub

@@ -143,13 +143,13 @@ Friend Module RaidRecovery
         Try
 
             SyncLock Gauges.ahd
-                ' Saves the previous ahc in ahi unless it was 100. The no-data exit below restores
+                ' Saves the previous ahc in Confidence unless it was 100. The no-data exit below restores
                 ' it from there.
-                Gauges.ahd.ahi = IIf(Gauges.ahc <> 100, Gauges.ahc, 0)
-                Gauges.ahd.ahj = 0
-                Gauges.ahd.ahk = 0
-                Gauges.ahd.ahl = 0
-                Gauges.ahd.ahm = 0
+                Gauges.ahd.Confidence = IIf(Gauges.ahc <> 100, Gauges.ahc, 0)
+                Gauges.ahd.CalculatedSectors = 0
+                Gauges.ahd.EvaluatedPairs = 0
+                Gauges.ahd.ParityCalculations = 0
+                Gauges.ahd.CalculatedDataSector = 0
             End SyncLock
             Gauges.ahc = 100
 
@@ -182,7 +182,7 @@ Friend Module RaidRecovery
             ' analysed.
             If Not Segments.brl.ContainsKey(lastCompleteRow) Then
                 SyncLock Gauges.ahd
-                    Gauges.ahc = Gauges.ahd.ahi
+                    Gauges.ahc = Gauges.ahd.Confidence
                 End SyncLock
                 Return False ' No data to work with
             End If
@@ -266,7 +266,7 @@ Friend Module RaidRecovery
 
             Journal.bpb(Text.aik(-1062897653), Gauges.ahc, Now.Subtract(tStart).TotalMinutes, Gauges.agz, Gauges.aha, Gauges.ahb)
             SyncLock Gauges.ahd
-                Log.bjv(Text.aik(-1062897464), Configuration.cyw, Gauges.ahc, Gauges.ahd.ahn)
+                Log.bjv(Text.aik(-1062897464), Configuration.cyw, Gauges.ahc, Gauges.ahd.RoundCounter)
             End SyncLock
 
             Return Gauges.ahc > 1
@@ -274,8 +274,8 @@ Friend Module RaidRecovery
             ' Round bookkeeping runs even when the rebuild failed or threw.
             SyncLock Gauges.ahd
                 Rounds.bre(Configuration.cyw)
-                Gauges.ahd.ahn += 1
-                Gauges.ahd.ahh = Gauges.ahd.ahn / 1000
+                Gauges.ahd.RoundCounter += 1
+                Gauges.ahd.TotalProgress = Gauges.ahd.RoundCounter / 1000
             End SyncLock
             Dim executionTimeMs As Long = Now.Subtract(tStart).TotalMilliseconds
             Log.bjv(Text.aik(-1062897525), StripeSettings.ChunkSize, StripeSettings.BaseOffset)
@@ -327,10 +327,6 @@ Friend Module RaidRecovery
     ''' </summary>
     Private Sub AnalyzeParity()
         candidates.Clear()
-        rowBuffers.Clear()
-        For disk As Integer = 0 To CInt(Configuration.cyy - 1)
-            rowBuffers.Add(New List(Of Byte()))
-        Next
         For row As Integer = 0 To CInt(activeArray.up - 1)
             Dim candidateColumns As New List(Of Integer)(2)
             For column As Integer = 0 To CInt(Configuration.cyy - 1)
@@ -344,29 +340,14 @@ Friend Module RaidRecovery
             candidates(row).Add(New StripeCandidate With {.Stripe = row, .Disk = -1})
         Next
 
-        Dim BytesToAnalyze As Long = (Configuration.cyw + 1) * Configuration.cyv
-        Dim statBytes As Long = Configuration.cyw * Configuration.cyv
-        Dim bytesPerRow As Long = activeArray.up * StripeSettings.ChunkSize
-        currentOffset = statBytes + bytesPerRow
-        ' This rounds to the first multiple of bytesPerRow above statBytes. Example: statBytes
-        ' 1000, bytesPerRow 300 gives 1300 - 100 = 1200, and statBytes 900 also gives 1200.
-        currentOffset -= currentOffset Mod bytesPerRow
-        While currentOffset + bytesPerRow < BytesToAnalyze
-            SyncLock Gauges.ahd
-                Gauges.ahd.ahl = (currentOffset - statBytes) / Configuration.cyv
-            End SyncLock
-            ' Read data for all disks
-            For i As Integer = 0 To CInt(Configuration.cyy - 1)
-                ReadDiskRows(i)
-            Next
-            ' Analyze from the newly read data
-            For row As Integer = 0 To CInt(candidates.Count - 1)
-                For column As Integer = 0 To CInt(candidates(row).Count - 1)
-                    CheckCandidate(candidates(row)(column))
-                Next
-            Next
-            currentOffset += bytesPerRow
-        End While
+        ReadRoundRows(Sub()
+                          ' Analyze from the newly read data
+                          For row As Integer = 0 To CInt(candidates.Count - 1)
+                              For column As Integer = 0 To CInt(candidates(row).Count - 1)
+                                  CheckCandidate(candidates(row)(column))
+                              Next
+                          Next
+                      End Sub)
 
         '--- Print analysis results
         Dim ex As RaidException
@@ -412,6 +393,35 @@ Friend Module RaidRecovery
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Reads this round's sectors of every disk, one period of activeArray.up rows at a time into
+    ''' rowBuffers, and runs analyze on each period.
+    ''' </summary>
+    Private Sub ReadRoundRows(ByVal analyze As Action)
+        rowBuffers.Clear()
+        For disk As Integer = 0 To CInt(Configuration.cyy - 1)
+            rowBuffers.Add(New List(Of Byte()))
+        Next
+        Dim BytesToAnalyze As Long = (Configuration.cyw + 1) * Configuration.cyv
+        Dim statBytes As Long = Configuration.cyw * Configuration.cyv
+        Dim bytesPerRow As Long = activeArray.up * StripeSettings.ChunkSize
+        currentOffset = statBytes + bytesPerRow
+        ' This rounds to the first multiple of bytesPerRow above statBytes. Example: statBytes
+        ' 1000, bytesPerRow 300 gives 1300 - 100 = 1200, and statBytes 900 also gives 1200.
+        currentOffset -= currentOffset Mod bytesPerRow
+        While currentOffset + bytesPerRow < BytesToAnalyze
+            SyncLock Gauges.ahd
+                Gauges.ahd.ParityCalculations = (currentOffset - statBytes) / Configuration.cyv
+            End SyncLock
+            ' Read data for all disks
+            For i As Integer = 0 To CInt(Configuration.cyy - 1)
+                ReadDiskRows(i)
+            Next
+            analyze()
+            currentOffset += bytesPerRow
+        End While
+    End Sub
+
     Private Sub ReportProgress()
         ' Example: ChunkSize 128, RowCount 4, cyy 4 gives 65536 / 128 = 512, then / 4 * 4 = 512.
         ' The limit never drops below 100.
@@ -445,7 +455,7 @@ Friend Module RaidRecovery
                 recoveredWebCapacity = numStripes * numDisks
             Case Raid.RaidLevel.RAID1E
                 recoveredWebCapacity = numStripes * numDisks
-            Case Raid.RaidLevel.RAID5
+            Case Raid.RaidLevel.RAID5, Raid.RaidLevel.RAID5E
                 recoveredWebCapacity = numStripes * (numDisks - 1) ' In RAID5, one disk is used for parity
             Case Raid.RaidLevel.RAID6
                 recoveredWebCapacity = numStripes * (numDisks - 2)
@@ -473,7 +483,7 @@ Friend Module RaidRecovery
         Log.bjv(Text.aik(-1062897156), lastDisk, lastOffset)
         Dim sparedPhysDisks As Raid.LongSet(Of Long) = New Raid.LongSet(Of Long)
         Dim sparedStripeUnits As Raid.LongSet(Of Long) = New Raid.LongSet(Of Long)
-        If Configuration.cyx = Raid.RaidLevel.RAID5 Then
+        If Configuration.cyx = Raid.RaidLevel.RAID5 OrElse Configuration.cyx = Raid.RaidLevel.RAID5E Then
             Dim maxOffset As Long = 0
             For Each sector As Dictionary(Of Long, Long) In RowCounters
                 For Each offset As Long In sector.Values
@@ -555,7 +565,7 @@ Friend Module RaidRecovery
             Log.bjv(Text.aik(-1062898162), webLayout.Count, recoveredWebCapacity)
             Return Nothing
         End If
-        If Configuration.cyx = Raid.RaidLevel.RAID5 Then
+        If Configuration.cyx = Raid.RaidLevel.RAID5 OrElse Configuration.cyx = Raid.RaidLevel.RAID5E Then
             ' Each unit's other columns in the same row become its members. Example: cyy 4 and
             ' unit 9 (row 2, column 1) give 8, 10 and 11.
             For disk As Integer = 0 To CInt(webLayout.Count - 1)
@@ -590,7 +600,41 @@ Friend Module RaidRecovery
         Next
     End Sub
 
+    ''' <summary>
+    ''' RAID-1E: the units ur(2k) and ur(2k + 1) are a chunk and its copy. Each pair is compared
+    ''' chunk by chunk in usageGrid (pairs of two all-zero chunks are skipped). When every pair is
+    ''' reliable, the first copy keeps the second's cell as its one member and the second copies
+    ''' leave ur; otherwise the array is dropped.
+    ''' </summary>
     Private Sub AnalyzeMirror()
+        ReadRoundRows(Sub()
+                          For k As Integer = 0 To activeArray.ur.Count \ 2 - 1
+                              Dim first As Long = activeArray.ur(2 * k).ve(0)
+                              Dim second As Long = activeArray.ur(2 * k + 1).ve(0)
+                              Dim firstChunk() As Byte = rowBuffers(CInt(ColumnOf(first)))(CInt(RowOf(first)))
+                              Dim secondChunk() As Byte = rowBuffers(CInt(ColumnOf(second)))(CInt(RowOf(second)))
+                              If hs.bvx(firstChunk) AndAlso hs.bvx(secondChunk) Then Continue For
+                              Dim counter As UsageCounter = usageGrid(CInt(first))(CInt(second))
+                              counter.Attempts += 1
+                              If hs.bvy(firstChunk, secondChunk, CULng(firstChunk.Length)) = 0 Then counter.Successes += 1
+                          Next
+                      End Sub)
+        Dim kept As New List(Of IRaidArray.Stripe)
+        For k As Integer = 0 To activeArray.ur.Count \ 2 - 1
+            Dim first As IRaidArray.Stripe = activeArray.ur(2 * k)
+            Dim second As IRaidArray.Stripe = activeArray.ur(2 * k + 1)
+            Dim counter As UsageCounter = usageGrid(CInt(first.ve(0)))(CInt(second.ve(0)))
+            Log.bjv("Mirror {0} / {1}: {2} of {3}", first.ve(0), second.ve(0), counter.Successes, counter.Attempts)
+            If Not counter.IsReliable() Then
+                activeArray = Nothing
+                Gauges.ahg("Mirror", 0, 1, 1)
+                Return
+            End If
+            first.vf.Add(second.ve(0))
+            kept.Add(first)
+        Next
+        activeArray.ur.Clear()
+        activeArray.ur.AddRange(kept)
     End Sub
 
 End Module

@@ -21,8 +21,8 @@ Module RedundancyPruner
         Dim removedIndices As New List(Of Integer)()
         Dim matchRates(,) As Double = New Double(0, 0) {}
         Dim equalCount As Integer
-        bt.ahs(0.0)
-        bt.ahq(Text.aik(-1062900079), True, False, Nothing)
+        SetProgress(0.0)
+        ShowTaskbarProgress(Text.aik(-1062900079), True, False, Nothing)
         Try
             matchRates = New Double(Configuration.cyy - 1, Configuration.cyy - 1) {}
             Dim sampleCount As Integer = 0
@@ -40,8 +40,8 @@ Module RedundancyPruner
                 ' Shows whichever limit is closer. For example, 2,500 samples after 150 s shows
                 ' 0.5, not 0.25.
                 progress = Math.Max(percent, Now.Subtract(startDate).TotalSeconds / 300)
-                bt.ahs(progress)
-                If bt.ahu Then
+                SetProgress(progress)
+                If IsProgressAborted() Then
                     Exit While
                 End If
                 Dim buckets(Configuration.cyy - 1) As ik.jp
@@ -53,7 +53,7 @@ Module RedundancyPruner
                         ' read is not counted.
                         Continue While
                     End If
-                    Raid.acn()
+                    ProcessEvents()
                     Dim isMatch As Boolean = hs.bvx(buckets(column).cvs)
                     If isMatch Then
                         equalCount += 1
@@ -126,7 +126,7 @@ Module RedundancyPruner
             keptArrays.CopyTo(Configuration.cyz, 0)
             Configuration.cyy = keptArrays.Count
         Finally
-            bt.ahr()
+            CloseProgress()
         End Try
     End Sub
 

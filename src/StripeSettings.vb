@@ -9,4 +9,12 @@ Friend Module StripeSettings
 
     Friend Revision As Integer = 0
 
+    ''' <summary>
+    ''' The chunk size and offset the pairing phase chose; 0, 0 when it found none.
+    ''' </summary>
+    Friend Sub dda(ByRef chunk As Long, ByRef offset As Long)
+        chunk = Segments.FoundChunkSize
+        offset = Segments.FoundOffset
+    End Sub
+
 End Module
