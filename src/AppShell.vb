@@ -44,11 +44,16 @@ Friend Module AppShell
     End Sub
 
     ''' <summary>
-    ''' Starts the system's browser with the address; when that fails, the address is shown.
+    ''' Starts the system's browser with the address (through xdg-open on Unix, where Mono does not
+    ''' open addresses); when that fails, the address is shown.
     ''' </summary>
     Friend Sub OpenBrowser(ByVal owner As IWin32Window, ByVal url As String)
         Try
-            Process.Start(url)
+            If Environment.OSVersion.Platform = PlatformID.Unix Then
+                Process.Start("xdg-open", url)
+            Else
+                Process.Start(url)
+            End If
         Catch ex As Exception
             Log.bjv(ex)
             MessageBox.Show(owner, "Der Browser konnte nicht gestartet werden. Bitte diese Adresse öffnen: " & url, "RAID Recovery", MessageBoxButtons.OK, MessageBoxIcon.Information)

@@ -88,6 +88,8 @@ Public Class MainWnd
     End Sub
 
     Private Sub SetTabs(ByVal t As TabPage)
+        ' On Mono, clearing the pages while one of their controls has the focus throws.
+        MainPages.Select()
         MainPages.TabPages.Clear()
         MainPages.TabPages.Add(t)
     End Sub
@@ -286,7 +288,7 @@ Public Class MainWnd
         WorkerThread.Abort()
         Do
             Threading.Thread.Sleep(50)
-        Loop While WorkerThread.ThreadState <> Threading.ThreadState.Stopped
+        Loop While (WorkerThread.ThreadState And Threading.ThreadState.Stopped) = 0
         AbortAnalysis()
     End Sub
 
@@ -573,7 +575,8 @@ Public Class MainWnd
                 If WorkerThread.ThreadState = Threading.ThreadState.Aborted Then
                     Exit Do
                 End If
-                If WorkerThread.ThreadState = Threading.ThreadState.Stopped Then
+                ' Mono leaves an aborted thread Stopped and AbortRequested, so the flag is tested.
+                If (WorkerThread.ThreadState And Threading.ThreadState.Stopped) <> 0 Then
                     Exit Do
                 End If
             Catch ex As NullReferenceException

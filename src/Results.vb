@@ -27,24 +27,24 @@ Friend Module Results
     End Sub
 
     ''' <summary>
-    ''' Asks for a file name and writes the layout document there as the import file.
+    ''' Asks for a file name (in the layout's dialog) and writes the layout document there as the
+    ''' import file.
     ''' </summary>
     Friend Function DoSaveAsImportFile(ByVal array As IRaidArray, ByVal owner As IWin32Window) As Boolean
-        Using dialog As New SaveFileDialog With {.Title = "Eingabedatei speichern", .Filter = "Eingabedatei (*.xml)|*.xml", .DefaultExt = "xml"}
-            If dialog.ShowDialog(owner) <> DialogResult.OK Then Return False
-            Try
-                Using writer As Xml.XmlWriter = Xml.XmlWriter.Create(dialog.FileName, XmlSettings)
-                    writer.WriteStartDocument()
-                    WriteXmlHeader(writer)
-                    array.WriteXml(writer)
-                    writer.WriteEndDocument()
-                End Using
-                Return True
-            Catch ex As Exception
-                MessageBox.Show(owner, "Fehler beim Speichern: " & ex.Message, "RAID Recovery - Speichern", MessageBoxButtons.OK, MessageBoxIcon.Error)
-                Return False
-            End Try
-        End Using
+        Dim dialog As SaveFileDialog = gMainWnd.SaveFileXml
+        If dialog.ShowDialog(owner) <> DialogResult.OK Then Return False
+        Try
+            Using writer As Xml.XmlWriter = Xml.XmlWriter.Create(dialog.FileName, XmlSettings)
+                writer.WriteStartDocument()
+                WriteXmlHeader(writer)
+                array.WriteXml(writer)
+                writer.WriteEndDocument()
+            End Using
+            Return True
+        Catch ex As Exception
+            MessageBox.Show(owner, "Fehler beim Speichern: " & ex.Message, "RAID Recovery - Speichern", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Return False
+        End Try
     End Function
 
     ''' <summary>
@@ -214,7 +214,8 @@ Friend Module Vhd
         PutBigEndian(f, 12, &H10000, 4)
         PutBigEndian(f, 16, -1, 8)
         PutBigEndian(f, 24, CLng((Now.ToUniversalTime() - New DateTime(2000, 1, 1)).TotalSeconds), 4)
-        System.Text.Encoding.ASCII.GetBytes("rrcv").CopyTo(f, 28)
+        ' Creator "win ": readers take the size from the footer, not from the geometry.
+        System.Text.Encoding.ASCII.GetBytes("win ").CopyTo(f, 28)
         PutBigEndian(f, 32, &H10000, 4)
         System.Text.Encoding.ASCII.GetBytes("Wi2k").CopyTo(f, 36)
         PutBigEndian(f, 40, size, 8)

@@ -6,11 +6,11 @@
 Friend Module TestDrives
 
     ''' <summary>
-    ''' Makes a set in a new folder and returns it; volume is the striped volume's bytes.
+    ''' Makes a set in a new folder and returns the folder; volume is the striped volume's bytes.
     ''' </summary>
-    Friend Function MakeSet(ByVal level As String, ByVal disks As Integer, ByVal chunkKB As Integer, ByRef volume() As Byte, Optional ByVal missing As Integer = -1, Optional ByVal spare As Boolean = False) As String
+    Friend Function MakeSet(ByVal level As String, ByVal disks As Integer, ByVal chunkKB As Integer, ByRef volume() As Byte, Optional ByVal missing As Integer = -1, Optional ByVal spare As Boolean = False, Optional ByVal recordMB As Integer = 8, Optional ByVal sizeMB As Integer = 16) As String
         Dim folder As String = IO.Path.Combine(IO.Path.GetTempPath(), "rr-tests", Guid.NewGuid().ToString("N"))
-        volume = MakeDrives.StandInDrives.Make(New MakeDrives.StandInDrives.Options With {.Folder = folder, .Level = level, .Disks = disks, .ChunkKB = chunkKB, .Missing = missing, .Spare = spare})
+        volume = MakeDrives.StandInDrives.Make(New MakeDrives.StandInDrives.Options With {.Folder = folder, .Level = level, .Disks = disks, .ChunkKB = chunkKB, .Missing = missing, .Spare = spare, .RecordMB = recordMB, .MemberMB = sizeMB})
         Return folder
     End Function
 
@@ -24,22 +24,31 @@ Friend Module TestDrives
     End Function
 
     ''' <summary>
-    ''' Selects the member drives (no spare) for an analysis, as the window does.
+    ''' Selects disks for an analysis, as the window does before StartWorker.
     ''' </summary>
-    Friend Sub SelectDisks(ByVal level As RaidLevel, ByVal disks As IEnumerable(Of gDisk))
+    Friend Sub SelectDisks(ByVal level As RaidLevel, ByVal disks As IEnumerable(Of ik.IRaidArrayBase))
         Program.InstallTraceListener()
         SelectedRaidType = level
-        SelectedDisks = disks.Cast(Of ik.IRaidArrayBase)().ToArray()
+        SelectedDisks = disks.ToArray()
         SelectedDiskCount = SelectedDisks.Length
     End Sub
 
     ''' <summary>
-    ''' All sectors of a disk.
+    ''' Makes a set, selects its member drives and runs the analysis; returns the volume.
     ''' </summary>
-    Friend Function ReadAll(ByVal disk As ik.IRaidArrayBase, ByVal sectors As Long) As Byte()
-        Dim data(CInt(sectors * 512 - 1)) As Byte
-        Assert.True(disk.sg(0, sectors, data, True, 0))
-        Return data
+    Friend Function Analyse(ByVal level As String, ByVal disks As Integer, ByVal chunkKB As Integer) As Byte()
+        Dim volume() As Byte = Nothing
+        SelectDisks([Enum].Parse(GetType(RaidLevel), level), ScanFolder(MakeSet(level, disks, chunkKB, volume)))
+        RunAnalysis()
+        Return volume
+    End Function
+
+    ''' <summary>
+    ''' True when the disk's first sectors are the volume.
+    ''' </summary>
+    Friend Function ReadsBack(ByVal disk As ik.IRaidArrayBase, ByVal volume() As Byte) As Boolean
+        Dim data(volume.Length - 1) As Byte
+        Return disk.sg(0, volume.Length \ 512, data, True, 0) AndAlso data.SequenceEqual(volume)
     End Function
 
 End Module

@@ -5,6 +5,7 @@
 ''' &amp;H2C), striped as RAID-0, 1+0, 1E, 5, 5E or 6 (Q in GF(2^8)).
 ''' Usage: MakeDrives folder level disks chunkKB [--size MB] [--records MB] [--prefix name]
 '''        [--missing index] [--spare] [--volume path] [--seed n]
+''' The spare is a blank drive named spare.img.
 ''' </summary>
 Public Module StandInDrives
 
@@ -122,7 +123,8 @@ Public Module StandInDrives
             If d = o.Missing Then Continue For
             IO.File.WriteAllBytes(IO.Path.Combine(o.Folder, o.Prefix & (d + 1) & ".img"), disks(d))
         Next
-        If o.Spare Then IO.File.WriteAllBytes(IO.Path.Combine(o.Folder, o.Prefix & "-spare.img"), New Byte(CInt(member - 1)) {})
+        ' The spare holds as much as all members together, so any result of the set fits on it.
+        If o.Spare Then IO.File.WriteAllBytes(IO.Path.Combine(o.Folder, "spare.img"), New Byte(CInt(member * n - 1)) {})
         If o.VolumePath IsNot Nothing Then IO.File.WriteAllBytes(o.VolumePath, volume)
         Return volume
     End Function
