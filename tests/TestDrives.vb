@@ -8,8 +8,19 @@ Friend Module TestDrives
     ''' <summary>
     ''' Makes a set in a new folder and returns the folder; volume is the striped volume's bytes.
     ''' </summary>
-    Friend Function MakeSet(ByVal level As String, ByVal disks As Integer, ByVal chunkKB As Integer, ByRef volume() As Byte, Optional ByVal missing As Integer = -1, Optional ByVal spare As Boolean = False, Optional ByVal recordMB As Integer = 8, Optional ByVal sizeMB As Integer = 16) As String
+    Private ReadOnly Root As String = MakeRoot()
+
+    ''' <summary>
+    ''' The folder of this run's sets, removed when the run ends.
+    ''' </summary>
+    Private Function MakeRoot() As String
         Dim folder As String = IO.Path.Combine(IO.Path.GetTempPath(), "rr-tests", Guid.NewGuid().ToString("N"))
+        AddHandler AppDomain.CurrentDomain.DomainUnload, Sub() IO.Directory.Delete(folder, True)
+        Return folder
+    End Function
+
+    Friend Function MakeSet(ByVal level As String, ByVal disks As Integer, ByVal chunkKB As Integer, ByRef volume() As Byte, Optional ByVal missing As Integer = -1, Optional ByVal spare As Boolean = False, Optional ByVal recordMB As Integer = 8, Optional ByVal sizeMB As Integer = 16) As String
+        Dim folder As String = IO.Path.Combine(Root, Guid.NewGuid().ToString("N"))
         volume = MakeDrives.StandInDrives.Make(New MakeDrives.StandInDrives.Options With {.Folder = folder, .Level = level, .Disks = disks, .ChunkKB = chunkKB, .Missing = missing, .Spare = spare, .RecordMB = recordMB, .MemberMB = sizeMB})
         Return folder
     End Function

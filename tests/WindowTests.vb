@@ -73,7 +73,7 @@ Public Class WindowTests
             window.LoadFileAsStrip2(image)
             Assert.StartsWith("Fehler beim Laden der Datei " & image & ".missing", answers.Messages.Single())
             window.BtnDisks.PerformButtonClick()
-            Assert.Equal({"disk1.img", "disk2.img", IO.Path.GetFileName(image)}, Listed(window).OrderBy(Function(n) n))
+            Assert.Equal({"disk1.img", "disk2.img", IO.Path.GetFileName(image)}.OrderBy(Function(n) n), Listed(window).OrderBy(Function(n) n))
             Assert.True(window.ListViewDisks.Items.Cast(Of ListViewItem)().Single(Function(i) TypeOf i.Tag Is gImageFile).Checked)
         End Using
     End Sub
