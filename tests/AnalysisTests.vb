@@ -48,10 +48,11 @@ Public Class AnalysisTests
         Assert.True(FindMissingDisk(last))
         Assert.Same(whole(2), last)
 
-        SelectDisks(RaidLevel.RAID5, ScanFolder(MakeSet("RAID5", 3, 64, volume, missing:=1)))
+        SelectDisks(RaidLevel.RAID5, ScanFolder(MakeSet("RAID5", 4, 64, volume, missing:=1)))
         Assert.False(FindMissingDisk(last))
-        ' As StartParityAnalysis does when the check finds a member missing.
+        ' As StartParityAnalysis does when the check finds a member missing: three drives become four.
         SelectDisks(RaidLevel.RAID5, SelectedDisks.Concat({New gVirtualDisk(SelectedDisks)}))
+        Assert.Equal(4, SelectedDiskCount)
         RunAnalysis()
         Assert.True(ReadsBack(WhatWasFound, volume))
     End Sub

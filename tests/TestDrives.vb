@@ -15,7 +15,7 @@ Friend Module TestDrives
     ''' </summary>
     Private Function MakeRoot() As String
         Dim folder As String = IO.Path.Combine(IO.Path.GetTempPath(), "rr-tests", Guid.NewGuid().ToString("N"))
-        AddHandler AppDomain.CurrentDomain.DomainUnload, Sub() IO.Directory.Delete(folder, True)
+        AddHandler AppDomain.CurrentDomain.DomainUnload, Sub() If IO.Directory.Exists(folder) Then IO.Directory.Delete(folder, True)
         Return folder
     End Function
 
