@@ -495,6 +495,9 @@ Friend Module RaidRecovery
             Dim minRecommendation As Long = maxOffset \ 2
             Log.bjv(Text.aik(-1062897251), minRecommendation)
             For i As Integer = 0 To CInt(numStripes - 1)
+                SyncLock Gauges.ahd
+                    Gauges.ahd.ParityCalculations = (i + 1) / numStripes
+                End SyncLock
                 Dim currentPhysDisk As Integer = -1
                 Dim currentMinOffset As Long = Long.MaxValue
                 For j As Integer = CInt(i * numDisks) To CInt((i + 1) * numDisks - 1)

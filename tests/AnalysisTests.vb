@@ -15,6 +15,8 @@ Public Class AnalysisTests
         Assert.Equal(chunkKB * 2L, WhatWasFound.Chunk)
         Assert.True(WhatWasFound.Size >= volume.Length \ 512)
         Assert.True(ReadsBack(WhatWasFound, volume))
+        ' The parity bar of RAID-5, 5E and 6 has moved in the last round.
+        Assert.Equal(level <> "RAID0", WhatHasBeenDone.ParityCalculations > 0)
     End Sub
 
     <Theory>
