@@ -148,7 +148,11 @@ Friend NotInheritable Class IRaidArray
             ok = ok AndAlso ReadCell(member, period, within, count, part, 0)
             hs.bwe(sum, part)
         Next
-        If ok OrElse fillOnError Then Array.Copy(If(ok, sum, New Byte(sum.Length - 1) {}), 0, buffer, bufferOffset, sum.Length)
+        If ok Then
+            Array.Copy(sum, 0, buffer, bufferOffset, sum.Length)
+        ElseIf fillOnError Then
+            Array.Clear(buffer, CInt(bufferOffset), sum.Length)
+        End If
         Return ok
     End Function
 
