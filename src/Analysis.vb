@@ -37,8 +37,7 @@ Friend Module Configuration
     Friend cza As Long = 0
 
     ''' <summary>
-    ''' Sectors analysed per round: 1000 rounds cover a disk, and a round holds at least two parity
-    ''' periods.
+    ''' Sectors analysed per round: 1000 rounds cover a disk.
     ''' </summary>
     Friend cyv As Long = 4096
 

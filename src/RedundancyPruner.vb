@@ -80,7 +80,7 @@ Module RedundancyPruner
                 sampleCount += 1
             End While
             Log.bjv(Text.aik(-1062900039), sampleCount)
-            ' Under 100 samples nothing is pruned. Finally still runs bt.ahr.
+            ' Under 100 samples nothing is pruned. Finally still runs CloseProgress.
             If sampleCount < 100 Then
                 Exit Sub
             End If
