@@ -34,7 +34,7 @@ Friend Module Crc32Utility
 
         Protected Overrides Sub HashCore(ByVal input() As Byte, ByVal offset As Integer, ByVal length As Integer)
             For i As Integer = 0 To CInt(length - 1)
-                Dim index As Integer = ((CInt(currentCrc) And 255) Xor input(i))
+                Dim index As Integer = ((CInt(currentCrc) And 255) Xor input(offset + i))
                 ' Clearing the low byte makes the division exact, and the mask drops the
                 ' sign-extended top byte. The result is a logical shift right by 8.
                 currentCrc = ((currentCrc And &HFFFFFF00) \ CLng(&H100)) And &HFFFFFF

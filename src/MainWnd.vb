@@ -19,6 +19,10 @@ Public Class MainWnd
     ''' Tells StartWorker not to show results after a stop.
     ''' </summary>
     Dim UserAborted As Boolean = False
+    ''' <summary>
+    ''' Set when the window is closed during a run; StartWorker closes it after its loop.
+    ''' </summary>
+    Dim CloseAfterRun As Boolean = False
     Dim StartProgressTime As DateTime
 
     Public Sub New()
@@ -328,12 +332,12 @@ Public Class MainWnd
 
         WriteToLog("SaveLayout")
         Try
-            Dim Writer As Xml.XmlWriter = Xml.XmlWriter.Create(SaveFileXml.FileName, XmlSettings)
-            Writer.WriteStartDocument()
-            WriteXmlHeader(Writer)
-            WhatWasFound.WriteXml(Writer)
-            Writer.WriteEndDocument()
-            Writer.Close()
+            Using Writer As Xml.XmlWriter = Xml.XmlWriter.Create(SaveFileXml.FileName, XmlSettings)
+                Writer.WriteStartDocument()
+                WriteXmlHeader(Writer)
+                WhatWasFound.WriteXml(Writer)
+                Writer.WriteEndDocument()
+            End Using
             ' Cleared only after the whole document has been written.
             LayoutChangedByUser = False
         Catch ex As Exception
@@ -348,7 +352,13 @@ Public Class MainWnd
             Exit Sub
         End If
         If BtnStop.Enabled Then
+            ' Closing stops the run at once, without the first click's warning. The window closes
+            ' once StartWorker's loop has ended: closed inside it, Mono's message pump drops the
+            ' quit and the program never ends.
+            AskClose = False
             BtnStop_Click(Nothing, Nothing)
+            CloseAfterRun = True
+            e.Cancel = True
         End If
     End Sub
 
@@ -586,6 +596,7 @@ Public Class MainWnd
             RefreshWhileWaiting()
             ProcessEvents()
         Loop
+        If CloseAfterRun Then Close()
         If UserAborted Then Exit Sub
         ShowResults()
     End Sub

@@ -371,7 +371,7 @@ Friend Module RaidRecovery
 
                 For k As Integer = 0 To CInt(activeArray.ur.Count - 1)
                     Dim expectedL1Start As Integer = activeArray.ur(k).ve(0)
-                    Dim expectedRowNo As Integer = expectedL1Start \ activeArray.up
+                    Dim expectedRowNo As Integer = expectedL1Start \ Configuration.cyy
                     If i = expectedRowNo Then
                         ' Each matching stripe must receive members exactly once.
                         Trace.Assert(activeArray.ur(k).vf.Count = 0, Text.aik(-1062897390))

@@ -183,6 +183,25 @@ Public Class WindowTests
     End Sub
 
     <Fact>
+    Public Sub ClosingDuringARunStopsItWithoutTheWarning()
+        Dim volume() As Byte = Nothing
+        Using window As MainWnd = StartWindow(MakeSet("RAID10", 4, 64, volume, recordMB:=32, sizeMB:=128)), answers As New Dialogs
+            Dim closed As Boolean = False
+            answers.OnTick = Sub()
+                                 If closed OrElse window.MainPages.SelectedTab IsNot window.TabProgress Then Return
+                                 closed = True
+                                 window.BeginInvoke(New Action(AddressOf window.Close))
+                             End Sub
+            Check(window, "disk1.img", "disk2.img", "disk3.img", "disk4.img")
+            window.BtnStartRaid10.PerformClick()
+            Assert.True(window.IsDisposed)
+            ' Only the message on the dropped mirrors: no stop warning, and the run did not end.
+            Assert.Contains("disk1.img, disk3.img", answers.Messages.Single())
+            Assert.True(WhatHasBeenDone.TotalProgress < 1)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub DrivesWithoutFileRecordsGiveNoResults()
         Dim volume() As Byte = Nothing
         Using window As MainWnd = StartWindow(MakeSet("RAID0", 3, 64, volume, recordMB:=0)), answers As New Dialogs
