@@ -109,12 +109,6 @@ Friend Module Gauges
     ''' </summary>
     Friend ahc As Double
 
-    Friend ReadOnly Property ahd() As AnalysisProgress
-        Get
-            Return WhatHasBeenDone
-        End Get
-    End Property
-
     ''' <summary>
     ''' Lowers the confidence to where value stands between min (0 %) and max (100 %).
     ''' </summary>
@@ -178,8 +172,8 @@ Friend Module Phases
                     End If
                 Next
                 done += count
-                SyncLock Gauges.ahd
-                    Gauges.ahd.CalculatedSectors = done / total
+                SyncLock WhatHasBeenDone
+                    WhatHasBeenDone.CalculatedSectors = done / total
                 End SyncLock
             Next
         Next
@@ -226,13 +220,13 @@ Friend Module Phases
             End If
             done += 1
             If done Mod 1024 = 0 Then
-                SyncLock Gauges.ahd
-                    Gauges.ahd.EvaluatedPairs = done / Records.Count
+                SyncLock WhatHasBeenDone
+                    WhatHasBeenDone.EvaluatedPairs = done / Records.Count
                 End SyncLock
             End If
         Next
-        SyncLock Gauges.ahd
-            Gauges.ahd.EvaluatedPairs = 1
+        SyncLock WhatHasBeenDone
+            WhatHasBeenDone.EvaluatedPairs = 1
         End SyncLock
         Gauges.aha = boundaries.Count
         ChooseChunk(boundaries)

@@ -191,7 +191,7 @@ Public Class MainWnd
             Exit Sub
         End If
 
-        Dim FilesAndFolders As New CList(Of String)
+        Dim FilesAndFolders As New List(Of String)
         For i = 0 To WhatWasFound.Files.Count - 1
             ' Each entry must be a gFolder holding at least one file. If the escaped name of a
             ' folder's first file repeats, the run is reported as having no results.

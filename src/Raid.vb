@@ -10,21 +10,6 @@ Friend Module Raid
     End Enum
 
     ''' <summary>
-    ''' A set: aew adds a value, aev tells whether it is held.
-    ''' </summary>
-    Friend NotInheritable Class LongSet(Of T)
-        Inherits HashSet(Of T)
-
-        Friend Sub aew(ByVal value As T)
-            Add(value)
-        End Sub
-
-        Friend Function aev(ByVal value As T) As Boolean
-            Return Contains(value)
-        End Function
-    End Class
-
-    ''' <summary>
     ''' The progress dialog that is open, registered by its Load handler.
     ''' </summary>
     Friend OpenProgressDialog As ProgressDialog = Nothing
@@ -85,10 +70,6 @@ Friend Module lt
     End Function
 
 End Module
-
-Friend Class CList(Of T)
-    Inherits List(Of T)
-End Class
 
 ''' <summary>
 ''' One sector of 512 bytes.

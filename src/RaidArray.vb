@@ -12,7 +12,7 @@ End Enum
 ''' A folder of disks.
 ''' </summary>
 Friend Class gFolder
-    Friend Files As New CList(Of ik.IRaidArrayBase)
+    Friend Files As New List(Of ik.IRaidArrayBase)
 End Class
 
 ''' <summary>
@@ -62,7 +62,7 @@ Friend NotInheritable Class IRaidArray
     Friend ReadOnly Chunk As Long
     Friend ReadOnly up As Long
     Friend ReadOnly ur As List(Of Stripe)
-    Friend Files As New CList(Of DiskRegion)
+    Friend Files As New List(Of DiskRegion)
     Friend Options As New List(Of ArrayOption)
 
     Public Sub New(ByVal chunk As Long, ByVal rows As Long, ByVal stripes As List(Of Stripe))

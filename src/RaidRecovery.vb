@@ -142,14 +142,14 @@ Friend Module RaidRecovery
         Dim tStart As DateTime = Now
         Try
 
-            SyncLock Gauges.ahd
+            SyncLock WhatHasBeenDone
                 ' Saves the previous ahc in Confidence unless it was 100. The no-data exit below restores
                 ' it from there.
-                Gauges.ahd.Confidence = IIf(Gauges.ahc <> 100, Gauges.ahc, 0)
-                Gauges.ahd.CalculatedSectors = 0
-                Gauges.ahd.EvaluatedPairs = 0
-                Gauges.ahd.ParityCalculations = 0
-                Gauges.ahd.CalculatedDataSector = 0
+                WhatHasBeenDone.Confidence = IIf(Gauges.ahc <> 100, Gauges.ahc, 0)
+                WhatHasBeenDone.CalculatedSectors = 0
+                WhatHasBeenDone.EvaluatedPairs = 0
+                WhatHasBeenDone.ParityCalculations = 0
+                WhatHasBeenDone.CalculatedDataSector = 0
             End SyncLock
             Gauges.ahc = 100
 
@@ -181,8 +181,8 @@ Friend Module RaidRecovery
             ' There are no segments for this chunk size, so ahc is restored and nothing is
             ' analysed.
             If Not Segments.brl.ContainsKey(lastCompleteRow) Then
-                SyncLock Gauges.ahd
-                    Gauges.ahc = Gauges.ahd.Confidence
+                SyncLock WhatHasBeenDone
+                    Gauges.ahc = WhatHasBeenDone.Confidence
                 End SyncLock
                 Return False ' No data to work with
             End If
@@ -265,17 +265,17 @@ Friend Module RaidRecovery
             End If
 
             Journal.bpb(Text.aik(-1062897653), Gauges.ahc, Now.Subtract(tStart).TotalMinutes, Gauges.agz, Gauges.aha, Gauges.ahb)
-            SyncLock Gauges.ahd
-                Log.bjv(Text.aik(-1062897464), Configuration.cyw, Gauges.ahc, Gauges.ahd.RoundCounter)
+            SyncLock WhatHasBeenDone
+                Log.bjv(Text.aik(-1062897464), Configuration.cyw, Gauges.ahc, WhatHasBeenDone.RoundCounter)
             End SyncLock
 
             Return Gauges.ahc > 1
         Finally
             ' Round bookkeeping runs even when the rebuild failed or threw.
-            SyncLock Gauges.ahd
+            SyncLock WhatHasBeenDone
                 Rounds.bre(Configuration.cyw)
-                Gauges.ahd.RoundCounter += 1
-                Gauges.ahd.TotalProgress = Gauges.ahd.RoundCounter / 1000
+                WhatHasBeenDone.RoundCounter += 1
+                WhatHasBeenDone.TotalProgress = WhatHasBeenDone.RoundCounter / 1000
             End SyncLock
             Dim executionTimeMs As Long = Now.Subtract(tStart).TotalMilliseconds
             Log.bjv(Text.aik(-1062897525), StripeSettings.ChunkSize, StripeSettings.BaseOffset)
@@ -410,8 +410,8 @@ Friend Module RaidRecovery
         ' 1000, bytesPerRow 300 gives 1300 - 100 = 1200, and statBytes 900 also gives 1200.
         currentOffset -= currentOffset Mod bytesPerRow
         While currentOffset + bytesPerRow < BytesToAnalyze
-            SyncLock Gauges.ahd
-                Gauges.ahd.ParityCalculations = (currentOffset - statBytes) / Configuration.cyv
+            SyncLock WhatHasBeenDone
+                WhatHasBeenDone.ParityCalculations = (currentOffset - statBytes) / Configuration.cyv
             End SyncLock
             ' Read data for all disks
             For i As Integer = 0 To CInt(Configuration.cyy - 1)
@@ -481,8 +481,8 @@ Friend Module RaidRecovery
         Next
         If lastDisk < 0 Then Return Nothing
         Log.bjv(Text.aik(-1062897156), lastDisk, lastOffset)
-        Dim sparedPhysDisks As Raid.LongSet(Of Long) = New Raid.LongSet(Of Long)
-        Dim sparedStripeUnits As Raid.LongSet(Of Long) = New Raid.LongSet(Of Long)
+        Dim sparedPhysDisks As HashSet(Of Long) = New HashSet(Of Long)
+        Dim sparedStripeUnits As HashSet(Of Long) = New HashSet(Of Long)
         If Configuration.cyx = Raid.RaidLevel.RAID5 OrElse Configuration.cyx = Raid.RaidLevel.RAID5E Then
             Dim maxOffset As Long = 0
             For Each sector As Dictionary(Of Long, Long) In RowCounters
@@ -495,8 +495,8 @@ Friend Module RaidRecovery
             Dim minRecommendation As Long = maxOffset \ 2
             Log.bjv(Text.aik(-1062897251), minRecommendation)
             For i As Integer = 0 To CInt(numStripes - 1)
-                SyncLock Gauges.ahd
-                    Gauges.ahd.ParityCalculations = (i + 1) / numStripes
+                SyncLock WhatHasBeenDone
+                    WhatHasBeenDone.ParityCalculations = (i + 1) / numStripes
                 End SyncLock
                 Dim currentPhysDisk As Integer = -1
                 Dim currentMinOffset As Long = Long.MaxValue
@@ -513,7 +513,7 @@ Friend Module RaidRecovery
                     End If
                 Next
                 If currentPhysDisk < 0 Then Continue For
-                sparedPhysDisks.aew(currentPhysDisk)
+                sparedPhysDisks.Add(currentPhysDisk)
             Next
             Dim curIndex As Integer = 0
             For Each physDisk As Integer In sparedPhysDisks
@@ -526,7 +526,7 @@ Friend Module RaidRecovery
         Dim webAtom As IRaidArray.Stripe = New IRaidArray.Stripe
         webAtom.ve.Add(lastDisk)
         webLayout.Add(webAtom)
-        sparedStripeUnits.aew(lastDisk)
+        sparedStripeUnits.Add(lastDisk)
         Log.bjv(Text.aik(-1062897245) + webAtom.ToString)
         While True
             Dim currentL2StripeStart As Long = webLayout(webLayout.Count - 1).ve(0)
@@ -535,7 +535,7 @@ Friend Module RaidRecovery
             ' Extends the chain from its tail along the strongest pair, skipping excluded cells.
             For Each pair As KeyValuePair(Of Long, Long) In RowCounters(CInt(currentL2StripeStart))
                 If pair.Value <= nearestOffset Then Continue For
-                If sparedPhysDisks.aev(pair.Key) Then Continue For
+                If sparedPhysDisks.Contains(pair.Key) Then Continue For
                 nearestOffset = pair.Value
                 nearestDisk = pair.Key
             Next
@@ -550,11 +550,11 @@ Friend Module RaidRecovery
                 Log.bjv(Text.aik(-1062898100))
                 Exit While
             End If
-            If sparedStripeUnits.aev(nearestDisk) Then
+            If sparedStripeUnits.Contains(nearestDisk) Then
                 Log.bjv(Text.aik(-1062898052) + CStr(nearestDisk))
                 Return Nothing ' Requested remapping twice
             Else
-                sparedStripeUnits.aew(nearestDisk)
+                sparedStripeUnits.Add(nearestDisk)
             End If
             Dim nextAtom As IRaidArray.Stripe = New IRaidArray.Stripe
             nextAtom.ve.Add(nearestDisk)
