@@ -1,10 +1,10 @@
 ''' <summary>
-''' The analysis settings. cyx, cyy and cyz are the window's SelectedRaidType, SelectedDiskCount
-''' and SelectedDisks.
+''' The analysis settings. Level, DiskCount and Disks are the window's SelectedRaidType,
+''' SelectedDiskCount and SelectedDisks.
 ''' </summary>
 Friend Module Configuration
 
-    Friend Property cyx() As RaidLevel
+    Friend Property Level() As RaidLevel
         Get
             Return SelectedRaidType
         End Get
@@ -13,7 +13,7 @@ Friend Module Configuration
         End Set
     End Property
 
-    Friend Property cyy() As Integer
+    Friend Property DiskCount() As Integer
         Get
             Return SelectedDiskCount
         End Get
@@ -22,11 +22,11 @@ Friend Module Configuration
         End Set
     End Property
 
-    Friend Property cyz() As ik.IRaidArrayBase()
+    Friend Property Disks() As BlockDevices.IRaidArrayBase()
         Get
             Return SelectedDisks
         End Get
-        Set(ByVal value As ik.IRaidArrayBase())
+        Set(ByVal value As BlockDevices.IRaidArrayBase())
             SelectedDisks = value
         End Set
     End Property
@@ -34,46 +34,46 @@ Friend Module Configuration
     ''' <summary>
     ''' The smallest member size in sectors.
     ''' </summary>
-    Friend cza As Long = 0
+    Friend SmallestDiskSize As Long = 0
 
     ''' <summary>
     ''' Sectors analysed per round: 1000 rounds cover a disk.
     ''' </summary>
-    Friend cyv As Long = 4096
+    Friend SectorsPerRound As Long = 4096
 
     ''' <summary>
     ''' The round, from 0.
     ''' </summary>
-    Friend cyw As Long = 0
+    Friend CurrentRound As Long = 0
 
     ''' <summary>
     ''' The array built by the last round.
     ''' </summary>
-    Friend czq As IRaidArray = Nothing
+    Friend BuiltArray As IRaidArray = Nothing
 
-    Friend Sub czu()
-        cza = If(cyz.Length = 0, 0, cyz.Min(Function(d) d.Size))
-        cyv = Math.Max(cza \ 1000, 4096)
+    Friend Sub UpdateSizes()
+        SmallestDiskSize = If(Disks.Length = 0, 0, Disks.Min(Function(d) d.Size))
+        SectorsPerRound = Math.Max(SmallestDiskSize \ 1000, 4096)
     End Sub
 
     ''' <summary>
     ''' Resets the analysis state for a new run; the sizes stay.
     ''' </summary>
-    Friend Sub dad()
-        cyw = 0
-        czq = Nothing
+    Friend Sub ResetAnalysis()
+        CurrentRound = 0
+        BuiltArray = Nothing
         WhatWasFound = Nothing
         Phases.Records.Clear()
         Phases.Numbers.Clear()
-        Segments.brl.Clear()
+        Segments.ByChunkSize.Clear()
         Segments.FoundChunkSize = 0
         Segments.FoundOffset = 0
         StripeSettings.ChunkSize = 0
         StripeSettings.BaseOffset = 0
-        Gauges.agz = 0
-        Gauges.aha = 0
-        Gauges.ahb = 0
-        Gauges.ahc = 0
+        Gauges.RecordsFound = 0
+        Gauges.BoundariesFound = 0
+        Gauges.RoundsFinished = 0
+        Gauges.RoundConfidence = 0
         SyncLock WhatHasBeenDone
             WhatHasBeenDone.TotalProgress = 0
             WhatHasBeenDone.Confidence = 0
@@ -92,36 +92,36 @@ Friend Module Gauges
     ''' <summary>
     ''' File records found.
     ''' </summary>
-    Friend agz As Long
+    Friend RecordsFound As Long
 
     ''' <summary>
     ''' Boundary segments found.
     ''' </summary>
-    Friend aha As Long
+    Friend BoundariesFound As Long
 
     ''' <summary>
     ''' Rounds finished.
     ''' </summary>
-    Friend ahb As Long
+    Friend RoundsFinished As Long
 
     ''' <summary>
     ''' Confidence of the current round in percent.
     ''' </summary>
-    Friend ahc As Double
+    Friend RoundConfidence As Double
 
     ''' <summary>
     ''' Lowers the confidence to where value stands between min (0 %) and max (100 %).
     ''' </summary>
-    Friend Sub ahg(ByVal name As String, ByVal value As Double, ByVal min As Double, ByVal max As Double)
+    Friend Sub LimitConfidence(ByVal name As String, ByVal value As Double, ByVal min As Double, ByVal max As Double)
         Dim level As Double
         If max = min Then
             level = If(value >= max, 100, 0)
         Else
             level = Math.Max(0, Math.Min(100, 100 * (value - min) / (max - min)))
         End If
-        If level < ahc Then
-            ahc = level
-            Log.bjv("Confidence limited by {0}: {1} gives {2:0.0} %", name, value, level)
+        If level < RoundConfidence Then
+            RoundConfidence = level
+            Log.Write("Confidence limited by {0}: {1} gives {2:0.0} %", name, value, level)
         End If
     End Sub
 
@@ -151,17 +151,17 @@ Friend Module Phases
     ''' <summary>
     ''' Reading phase: the round's sectors of every member.
     ''' </summary>
-    Friend Sub wf()
+    Friend Sub ReadRecords()
         Const Batch As Integer = 256
-        Dim first As Long = Configuration.cyw * Configuration.cyv
-        Dim last As Long = Math.Min(first + Configuration.cyv, Configuration.cza)
+        Dim first As Long = Configuration.CurrentRound * Configuration.SectorsPerRound
+        Dim last As Long = Math.Min(first + Configuration.SectorsPerRound, Configuration.SmallestDiskSize)
         Dim buffer(Batch * 512 - 1) As Byte
-        Dim total As Double = Math.Max(1, (last - first) * Configuration.cyy)
+        Dim total As Double = Math.Max(1, (last - first) * Configuration.DiskCount)
         Dim done As Long = 0
-        For disk As Integer = 0 To Configuration.cyy - 1
+        For disk As Integer = 0 To Configuration.DiskCount - 1
             For sector As Long = first To last - 1 Step Batch
                 Dim count As Integer = CInt(Math.Min(Batch, last - sector))
-                Configuration.cyz(disk).sg(sector, count, buffer, True, 0)
+                Configuration.Disks(disk).ReadSectors(sector, count, buffer, True, 0)
                 For i As Integer = 0 To count - 1
                     Dim at As Integer = i * 512
                     If buffer(at) = &H46 AndAlso buffer(at + 1) = &H49 AndAlso buffer(at + 2) = &H4C AndAlso buffer(at + 3) = &H45 Then
@@ -177,7 +177,7 @@ Friend Module Phases
                 End SyncLock
             Next
         Next
-        Gauges.agz = Records.Count
+        Gauges.RecordsFound = Records.Count
     End Sub
 
     ''' <summary>
@@ -190,10 +190,10 @@ Friend Module Phases
     ''' of records towards the boundary, and any place of n followed by n + 1 makes a run. The chunk
     ''' size and offset come from the boundary segments.
     ''' </summary>
-    Friend Sub wg()
+    Friend Sub PairRecords()
         Dim boundaries As New List(Of Segments.Segment)
         Dim mirrors As New List(Of Segments.Segment)
-        Dim mirrored As Boolean = Configuration.cyx = RaidLevel.RAID1E
+        Dim mirrored As Boolean = Configuration.Level = RaidLevel.RAID1E
         Dim done As Long = 0
         For Each pair As KeyValuePair(Of Long, List(Of Place)) In Records
             Dim here As List(Of Place) = Ordered(pair.Value)
@@ -228,15 +228,15 @@ Friend Module Phases
         SyncLock WhatHasBeenDone
             WhatHasBeenDone.EvaluatedPairs = 1
         End SyncLock
-        Gauges.aha = boundaries.Count
+        Gauges.BoundariesFound = boundaries.Count
         ChooseChunk(boundaries)
-        Segments.brl.Clear()
+        Segments.ByChunkSize.Clear()
         If Segments.FoundChunkSize = 0 Then Return
         Dim size As Long = Segments.FoundChunkSize
         Dim offset As Long = Segments.FoundOffset
-        Dim fitting As List(Of Segments.Segment) = boundaries.Where(Function(s) (s.brz + 1) Mod size = offset AndAlso s.bsb Mod size = offset).ToList()
+        Dim fitting As List(Of Segments.Segment) = boundaries.Where(Function(s) (s.FromSector + 1) Mod size = offset AndAlso s.ToSector Mod size = offset).ToList()
         fitting.AddRange(mirrors)
-        Segments.brl(size) = fitting
+        Segments.ByChunkSize(size) = fitting
     End Sub
 
     Private Function Ordered(ByVal places As List(Of Place)) As List(Of Place)
@@ -261,7 +261,7 @@ Friend Module Phases
     End Function
 
     Private Function NewSegment(ByVal from As Place, ByVal toDisk As Long, ByVal toSector As Long) As Segments.Segment
-        Return New Segments.Segment With {.bry = from.Disk, .brz = from.Sector, .bsa = toDisk, .bsb = toSector}
+        Return New Segments.Segment With {.FromDisk = from.Disk, .FromSector = from.Sector, .ToDisk = toDisk, .ToSector = toSector}
     End Function
 
     ''' <summary>
@@ -276,7 +276,7 @@ Friend Module Phases
         Do While size >= 8
             Dim counts As New Dictionary(Of Long, Integer)
             For Each s As Segments.Segment In boundaries
-                For Each remainder As Long In {(s.brz + 1) Mod size, s.bsb Mod size}
+                For Each remainder As Long In {(s.FromSector + 1) Mod size, s.ToSector Mod size}
                     Dim n As Integer = 0
                     counts.TryGetValue(remainder, n)
                     counts(remainder) = n + 1
@@ -297,47 +297,48 @@ End Module
 Friend Module Segments
 
     ''' <summary>
-    ''' Where the array's data goes on: from sector brz of disk bry to sector bsb of disk bsa.
+    ''' Where the array's data goes on: from sector FromSector of disk FromDisk to sector ToSector
+    ''' of disk ToDisk.
     ''' </summary>
     Friend NotInheritable Class Segment
-        Friend bry As Long
-        Friend brz As Long
-        Friend bsa As Long
-        Friend bsb As Long
+        Friend FromDisk As Long
+        Friend FromSector As Long
+        Friend ToDisk As Long
+        Friend ToSector As Long
     End Class
 
     ''' <summary>
     ''' For the chosen chunk size: the boundary segments that fit it, and the mirror segments.
     ''' </summary>
-    Friend brl As New Dictionary(Of Long, List(Of Segment))
+    Friend ByChunkSize As New Dictionary(Of Long, List(Of Segment))
 
     Friend FoundChunkSize As Long = 0
     Friend FoundOffset As Long = 0
 
 End Module
 
-Friend Module Diagnostics2
+Friend Module RoundTimer
 
     Private ReadOnly Watch As New Stopwatch
 
-    Friend Sub btq()
+    Friend Sub StartTiming()
         Watch.Restart()
     End Sub
 
-    Friend Sub btt()
+    Friend Sub StopTiming()
         Watch.Stop()
     End Sub
 
-    Friend Function btw() As String
-        Return String.Format("Round {0}: {1} records, {2} boundaries, chunk {3}, offset {4}, confidence {5:0.0} %, {6} ms", Configuration.cyw, Gauges.agz, Gauges.aha, StripeSettings.ChunkSize, StripeSettings.BaseOffset, Gauges.ahc, Watch.ElapsedMilliseconds)
+    Friend Function Summary() As String
+        Return String.Format("Round {0}: {1} records, {2} boundaries, chunk {3}, offset {4}, confidence {5:0.0} %, {6} ms", Configuration.CurrentRound, Gauges.RecordsFound, Gauges.BoundariesFound, StripeSettings.ChunkSize, StripeSettings.BaseOffset, Gauges.RoundConfidence, Watch.ElapsedMilliseconds)
     End Function
 
 End Module
 
 Friend Module Rounds
 
-    Friend Sub bre(ByVal round As Long)
-        Gauges.ahb = round + 1
+    Friend Sub MarkFinished(ByVal round As Long)
+        Gauges.RoundsFinished = round + 1
     End Sub
 
 End Module
@@ -355,29 +356,29 @@ Friend Module Analysis
     ''' </summary>
     Friend Sub RunAnalysis()
         Try
-            Configuration.dad()
-            Configuration.czu()
-            Select Case Configuration.cyx
+            Configuration.ResetAnalysis()
+            Configuration.UpdateSizes()
+            Select Case Configuration.Level
                 Case RaidLevel.RAID5, RaidLevel.RAID5E, RaidLevel.RAID6
-                    RowCount = Configuration.cyy
+                    RowCount = Configuration.DiskCount
                 Case Else
                     RowCount = 2
             End Select
             Do
                 Try
-                    If RunRebuild() Then WhatWasFound = Configuration.czq
+                    If RunRebuild() Then WhatWasFound = Configuration.BuiltArray
                 Catch ex As RaidException
-                    Log.bjv(ex)
+                    Log.Write(ex)
                 End Try
-                If (Configuration.cyw + 1) * Configuration.cyv >= Configuration.cza OrElse Gauges.ahc >= 100 Then Exit Do
-                Configuration.cyw += 1
+                If (Configuration.CurrentRound + 1) * Configuration.SectorsPerRound >= Configuration.SmallestDiskSize OrElse Gauges.RoundConfidence >= 100 Then Exit Do
+                Configuration.CurrentRound += 1
             Loop
             SyncLock WhatHasBeenDone
                 WhatHasBeenDone.CalculatedDataSector = 1
                 WhatHasBeenDone.TotalProgress = 1
             End SyncLock
         Catch ex As Threading.ThreadAbortException
-            Log.bjv("Analysis stopped in round {0}", Configuration.cyw)
+            Log.Write("Analysis stopped in round {0}", Configuration.CurrentRound)
         End Try
     End Sub
 
@@ -386,11 +387,11 @@ Friend Module Analysis
     ''' cancels.
     ''' </summary>
     Friend Function LayoutContainsOnlyFileSystemData() As Boolean
-        Dim removed As New List(Of ik.IRaidArrayBase)
+        Dim removed As New List(Of BlockDevices.IRaidArrayBase)
         Dim pruned As Boolean = RedundancyPruner.TryPruneColumns(removed)
         If IsProgressAborted() Then Return False
         If Not pruned Then Return True
-        Dim names As String = String.Join(", ", removed.Select(Function(d) d.tm))
+        Dim names As String = String.Join(", ", removed.Select(Function(d) d.DisplayName))
         WriteToLog("MirrorsRemoved", names)
         Return MessageBox.Show(gMainWnd, "Diese Datenträger sind Spiegel eines anderen und werden nicht analysiert: " & names & ". Es werden " & SelectedDiskCount & " Datenträger analysiert.", "RAID Recovery - Spiegel", MessageBoxButtons.OKCancel, MessageBoxIcon.Information) = DialogResult.OK
     End Function
@@ -400,30 +401,30 @@ Friend Module Analysis
     ''' member (disk is then the last one); else False.
     ''' </summary>
     Friend Function FindMissingDisk(ByRef disk As gDiskBase) As Boolean
-        Configuration.czu()
+        Configuration.UpdateSizes()
         Dim sum(511) As Byte
         Dim part(511) As Byte
         Dim tested As Integer = 0
         Dim zero As Integer = 0
         For i As Integer = 1 To 1000
-            Dim position As Long = lt.duc(0, Configuration.cza)
+            Dim position As Long = RandomNumbers.NextLong(0, Configuration.SmallestDiskSize)
             Array.Clear(sum, 0, sum.Length)
             Dim blank As Boolean = True
-            For Each member As ik.IRaidArrayBase In Configuration.cyz
-                member.sg(position, 1, part, True, 0)
-                blank = blank AndAlso hs.bvx(part)
-                hs.bwe(sum, part)
+            For Each member As BlockDevices.IRaidArrayBase In Configuration.Disks
+                member.ReadSectors(position, 1, part, True, 0)
+                blank = blank AndAlso SectorBuffers.IsZero(part)
+                SectorBuffers.XorInto(sum, part)
             Next
             If blank Then Continue For
             tested += 1
-            If hs.bvx(sum) Then zero += 1
+            If SectorBuffers.IsZero(sum) Then zero += 1
             If tested = 200 Then Exit For
         Next
         If tested = 0 OrElse zero * 10 < tested * 9 Then
             disk = Nothing
             Return False
         End If
-        disk = CType(Configuration.cyz(Configuration.cyz.Length - 1), gDiskBase)
+        disk = CType(Configuration.Disks(Configuration.Disks.Length - 1), gDiskBase)
         Return True
     End Function
 

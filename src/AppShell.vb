@@ -6,17 +6,17 @@ Friend Module AppShell
     Friend gMainWnd As MainWnd = Nothing
 
     ''' <summary>
-    ''' The member disks chosen for the analysis, in order (Configuration.cyz).
+    ''' The member disks chosen for the analysis, in order (Configuration.Disks).
     ''' </summary>
-    Friend SelectedDisks() As ik.IRaidArrayBase = New ik.IRaidArrayBase() {}
+    Friend SelectedDisks() As BlockDevices.IRaidArrayBase = New BlockDevices.IRaidArrayBase() {}
 
     ''' <summary>
-    ''' Their number (Configuration.cyy).
+    ''' Their number (Configuration.DiskCount).
     ''' </summary>
     Friend SelectedDiskCount As Integer = 0
 
     ''' <summary>
-    ''' The RAID level chosen (Configuration.cyx).
+    ''' The RAID level chosen (Configuration.Level).
     ''' </summary>
     Friend SelectedRaidType As RaidLevel = RaidLevel.RAID0
 
@@ -55,7 +55,7 @@ Friend Module AppShell
                 Process.Start(url)
             End If
         Catch ex As Exception
-            Log.bjv(ex)
+            Log.Write(ex)
             MessageBox.Show(owner, "Der Browser konnte nicht gestartet werden. Bitte diese Adresse öffnen: " & url, "RAID Recovery", MessageBoxButtons.OK, MessageBoxIcon.Information)
         End Try
     End Sub

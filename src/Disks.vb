@@ -1,6 +1,6 @@
 Imports System.Runtime.InteropServices
 
-Friend Module ik
+Friend Module BlockDevices
 
     ''' <summary>
     ''' A block device of 512-byte sectors.
@@ -14,32 +14,32 @@ Friend Module ik
         ''' <summary>
         ''' The name shown.
         ''' </summary>
-        Friend tm As String = String.Empty
+        Friend DisplayName As String = String.Empty
 
         ''' <summary>
         ''' Path or device.
         ''' </summary>
-        Friend sf As String = String.Empty
+        Friend DevicePath As String = String.Empty
 
         ''' <summary>
         ''' Reads count sectors into buffer at bufferOffset. False when any read failed; failed
         ''' sectors are zero-filled when fillOnError.
         ''' </summary>
-        Friend MustOverride Function sg(ByVal sector As Long, ByVal count As Long, ByVal buffer() As Byte, ByVal fillOnError As Boolean, ByVal bufferOffset As Long) As Boolean
+        Friend MustOverride Function ReadSectors(ByVal sector As Long, ByVal count As Long, ByVal buffer() As Byte, ByVal fillOnError As Boolean, ByVal bufferOffset As Long) As Boolean
 
         ''' <summary>
-        ''' Reads one sector into bucket.cvs, creating the bucket when it is Nothing.
+        ''' Reads one sector into bucket.Data, creating the bucket when it is Nothing.
         ''' </summary>
-        Friend Function rj(ByVal sector As Long, ByRef bucket As jp) As Boolean
-            If bucket Is Nothing Then bucket = New jp
-            Return sg(sector, 1, bucket.cvs, True, 0)
+        Friend Function ReadSector(ByVal sector As Long, ByRef bucket As SectorBucket) As Boolean
+            If bucket Is Nothing Then bucket = New SectorBucket
+            Return ReadSectors(sector, 1, bucket.Data, True, 0)
         End Function
 
         ''' <summary>
-        ''' tm with the characters that file names don't allow replaced.
+        ''' DisplayName with the characters that file names don't allow replaced.
         ''' </summary>
         Friend Function GetEscapedName() As String
-            Dim name As String = tm
+            Dim name As String = DisplayName
             For Each c As Char In IO.Path.GetInvalidFileNameChars()
                 name = name.Replace(c, "_"c)
             Next
@@ -50,14 +50,14 @@ Friend Module ik
     ''' <summary>
     ''' One sector.
     ''' </summary>
-    Friend NotInheritable Class jp
-        Friend cvs(511) As Byte
+    Friend NotInheritable Class SectorBucket
+        Friend Data(511) As Byte
     End Class
 
 End Module
 
 Friend MustInherit Class gDiskBase
-    Inherits ik.IRaidArrayBase
+    Inherits BlockDevices.IRaidArrayBase
 End Class
 
 ''' <summary>
@@ -69,21 +69,21 @@ Friend Class gDisk
     Private Reader As IO.Stream
 
     Public Sub New(ByVal path As String, ByVal name As String)
-        sf = path
-        tm = name
+        DevicePath = path
+        DisplayName = name
         Reader = OpenStream(IO.FileAccess.Read)
         Size = DeviceLength(Reader) \ 512
     End Sub
 
     Friend Function GetInfoString() As String
-        Return tm & " - " & sf
+        Return DisplayName & " - " & DevicePath
     End Function
 
     Friend Sub ReadSector512(ByVal sector As Long, ByVal h As gHDRLight)
-        sg(sector, 1, h.Data, True, 0)
+        ReadSectors(sector, 1, h.Data, True, 0)
     End Sub
 
-    Friend Overrides Function sg(ByVal sector As Long, ByVal count As Long, ByVal buffer() As Byte, ByVal fillOnError As Boolean, ByVal bufferOffset As Long) As Boolean
+    Friend Overrides Function ReadSectors(ByVal sector As Long, ByVal count As Long, ByVal buffer() As Byte, ByVal fillOnError As Boolean, ByVal bufferOffset As Long) As Boolean
         Dim length As Integer = CInt(count * 512)
         Dim done As Integer = 0
         SyncLock Reader
@@ -97,7 +97,7 @@ Friend Class gDisk
                     Loop
                 End If
             Catch ex As IO.IOException
-                Log.bjv(ex)
+                Log.Write(ex)
             End Try
         End SyncLock
         If done < length AndAlso fillOnError Then Array.Clear(buffer, CInt(bufferOffset) + done, length - done)
@@ -108,12 +108,12 @@ Friend Class gDisk
     ''' A stream on the device; Windows drives are opened through kernel32.
     ''' </summary>
     Friend Function OpenStream(ByVal access As IO.FileAccess) As IO.Stream
-        If sf.StartsWith("\\.\") Then
-            Dim handle As Microsoft.Win32.SafeHandles.SafeFileHandle = CreateFile(sf, If(access = IO.FileAccess.Read, GENERIC_READ, GENERIC_READ Or GENERIC_WRITE), FILE_SHARE_READ Or FILE_SHARE_WRITE, IntPtr.Zero, OPEN_EXISTING, 0, IntPtr.Zero)
-            If handle.IsInvalid Then Throw New IO.IOException("Der Datenträger " & sf & " kann nicht geöffnet werden.")
+        If DevicePath.StartsWith("\\.\") Then
+            Dim handle As Microsoft.Win32.SafeHandles.SafeFileHandle = CreateFile(DevicePath, If(access = IO.FileAccess.Read, GENERIC_READ, GENERIC_READ Or GENERIC_WRITE), FILE_SHARE_READ Or FILE_SHARE_WRITE, IntPtr.Zero, OPEN_EXISTING, 0, IntPtr.Zero)
+            If handle.IsInvalid Then Throw New IO.IOException("Der Datenträger " & DevicePath & " kann nicht geöffnet werden.")
             Return New IO.FileStream(handle, access)
         End If
-        Return New IO.FileStream(sf, IO.FileMode.Open, access, IO.FileShare.ReadWrite)
+        Return New IO.FileStream(DevicePath, IO.FileMode.Open, access, IO.FileShare.ReadWrite)
     End Function
 
     Private Shared Function DeviceLength(ByVal stream As IO.Stream) As Long
@@ -155,7 +155,7 @@ Friend Class gDiskImage
     End Sub
 
     Friend Function GetFileName() As String
-        Return sf
+        Return DevicePath
     End Function
 End Class
 
@@ -176,22 +176,22 @@ End Class
 Friend NotInheritable Class gVirtualDisk
     Inherits gDiskBase
 
-    Private ReadOnly Members() As ik.IRaidArrayBase
+    Private ReadOnly Members() As BlockDevices.IRaidArrayBase
 
-    Public Sub New(ByVal disks() As ik.IRaidArrayBase)
-        Members = CType(disks.Clone(), ik.IRaidArrayBase())
+    Public Sub New(ByVal disks() As BlockDevices.IRaidArrayBase)
+        Members = CType(disks.Clone(), BlockDevices.IRaidArrayBase())
         Size = Members.Min(Function(d) d.Size)
-        tm = "Virtueller Datenträger"
-        sf = tm
+        DisplayName = "Virtueller Datenträger"
+        DevicePath = DisplayName
     End Sub
 
-    Friend Overrides Function sg(ByVal sector As Long, ByVal count As Long, ByVal buffer() As Byte, ByVal fillOnError As Boolean, ByVal bufferOffset As Long) As Boolean
+    Friend Overrides Function ReadSectors(ByVal sector As Long, ByVal count As Long, ByVal buffer() As Byte, ByVal fillOnError As Boolean, ByVal bufferOffset As Long) As Boolean
         Dim sum(CInt(count * 512 - 1)) As Byte
         Dim part(sum.Length - 1) As Byte
         Dim ok As Boolean = True
-        For Each disk As ik.IRaidArrayBase In Members
-            ok = disk.sg(sector, count, part, True, 0) And ok
-            hs.bwe(sum, part)
+        For Each disk As BlockDevices.IRaidArrayBase In Members
+            ok = disk.ReadSectors(sector, count, part, True, 0) And ok
+            SectorBuffers.XorInto(sum, part)
         Next
         If ok OrElse fillOnError Then Array.Copy(sum, 0, buffer, bufferOffset, sum.Length)
         Return ok
@@ -240,7 +240,7 @@ Friend Module DiskScan
         Try
             FoundDisks.Add(New gDisk(path, name))
         Catch ex As Exception
-            Log.bjv("Drive {0} not opened: {1}", path, ex.Message)
+            Log.Write("Drive {0} not opened: {1}", path, ex.Message)
         End Try
     End Sub
 
@@ -249,7 +249,7 @@ Friend Module DiskScan
     ''' partitions of its MBR; the whole disk without one).
     ''' </summary>
     Friend Function CreateListViewItem(ByVal disk As gDisk, ByVal listView As ListView) As ListViewItem
-        Dim item As New ListViewItem(disk.tm)
+        Dim item As New ListViewItem(disk.DisplayName)
         item.Tag = disk
         item.SubItems.Add(FormatSize(disk.Size * 512))
         item.SubItems.Add(FormatSize(FreeSectors(disk) * 512))

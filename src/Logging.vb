@@ -14,11 +14,11 @@ End Module
 Friend Module Log
     Friend ReadOnly FileName As String = IO.Path.Combine(IO.Path.GetTempPath(), "RaidRecovery.log")
 
-    Friend Sub bjv(ByVal format As String, ByVal ParamArray args() As Object)
+    Friend Sub Write(ByVal format As String, ByVal ParamArray args() As Object)
         AppendLine(FileName, format, args)
     End Sub
 
-    Friend Sub bjv(ByVal ex As Exception)
+    Friend Sub Write(ByVal ex As Exception)
         AppendLine(FileName, "{0}", New Object() {ex.ToString()})
     End Sub
 
@@ -51,7 +51,7 @@ End Module
 Friend Module Journal
     Friend ReadOnly FileName As String = IO.Path.Combine(IO.Path.GetTempPath(), "RaidRecovery.journal")
 
-    Friend Sub bpb(ByVal format As String, ByVal ParamArray args() As Object)
+    Friend Sub Write(ByVal format As String, ByVal ParamArray args() As Object)
         Log.AppendLine(FileName, format, args)
     End Sub
 End Module
@@ -62,7 +62,7 @@ Friend Module WindowLog
     ''' Writes an event of the window with its values to the log.
     ''' </summary>
     Friend Sub WriteToLog(ByVal eventName As String, ByVal ParamArray values() As Object)
-        Log.bjv("Event {0}: {1}", eventName, String.Join(", ", values))
+        Log.Write("Event {0}: {1}", eventName, String.Join(", ", values))
     End Sub
 
     Friend Sub WriteDiskInfoToLog(ByVal listView As ListView)
@@ -71,7 +71,7 @@ Friend Module WindowLog
             For Each subItem As ListViewItem.ListViewSubItem In item.SubItems
                 columns.Add(subItem.Text)
             Next
-            Log.bjv("Disk {0} checked={1}", String.Join(" | ", columns), item.Checked)
+            Log.Write("Disk {0} checked={1}", String.Join(" | ", columns), item.Checked)
         Next
     End Sub
 

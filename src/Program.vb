@@ -27,15 +27,15 @@ Friend Module Program
         Inherits TraceListener
 
         Public Overrides Sub Write(ByVal message As String)
-            Log.bjv("{0}", message)
+            Log.Write("{0}", message)
         End Sub
 
         Public Overrides Sub WriteLine(ByVal message As String)
-            Log.bjv("{0}", message)
+            Log.Write("{0}", message)
         End Sub
 
         Public Overrides Sub Fail(ByVal message As String, ByVal detailMessage As String)
-            Log.bjv("Assertion failed: {0} {1}", message, detailMessage)
+            Log.Write("Assertion failed: {0} {1}", message, detailMessage)
             Throw New RaidException(message)
         End Sub
     End Class

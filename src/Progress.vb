@@ -15,11 +15,11 @@ Friend NotInheritable Class AnalysisProgress
     Friend RoundCounter As Long
 End Class
 
-Friend Module bt
+Friend Module ProgressCancel
     ''' <summary>
     ''' Set by the progress dialog's Cancel button.
     ''' </summary>
-    Friend aho As Boolean = False
+    Friend Requested As Boolean = False
 End Module
 
 Friend Module Progress
@@ -36,7 +36,7 @@ Friend Module Progress
     ''' </summary>
     Friend Sub ShowTaskbarProgress(ByVal text As String, ByVal canCancel As Boolean, ByVal showTime As Boolean, ByVal owner As IWin32Window)
         CloseProgress()
-        bt.aho = False
+        ProgressCancel.Requested = False
         ShowTimeLeft = showTime
         ProgressStart = Now
         LastValue = -1
@@ -67,12 +67,12 @@ Friend Module Progress
     End Sub
 
     Friend Function IsProgressAborted() As Boolean
-        Return bt.aho
+        Return ProgressCancel.Requested
     End Function
 
     Friend Sub CloseProgress()
         Dim dialog As ProgressDialog = Raid.OpenProgressDialog
-        Raid.act(Nothing)
+        Raid.RegisterProgressDialog(Nothing)
         If dialog Is Nothing Then Return
         dialog.Close()
         dialog.Dispose()

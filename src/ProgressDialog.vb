@@ -1,7 +1,7 @@
 Friend Class ProgressDialog
     Private Sub btnCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCancel.Click
         ' Disabled after one click so the cancel request is raised only once.
-        bt.aho = True
+        ProgressCancel.Requested = True
         btnCancel.Enabled = False
     End Sub
 
@@ -9,9 +9,9 @@ Friend Class ProgressDialog
         Try
             Icon = Icon.ExtractAssociatedIcon(Application.ExecutablePath)
         Catch ex As Exception
-            Log.bjv(ex)
+            Log.Write(ex)
         End Try
-        Raid.act(Me)
+        Raid.RegisterProgressDialog(Me)
     End Sub
 
     Protected Overrides ReadOnly Property CreateParams() As CreateParams

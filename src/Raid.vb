@@ -14,7 +14,7 @@ Friend Module Raid
     ''' </summary>
     Friend OpenProgressDialog As ProgressDialog = Nothing
 
-    Friend Sub act(ByVal dialog As ProgressDialog)
+    Friend Sub RegisterProgressDialog(ByVal dialog As ProgressDialog)
         OpenProgressDialog = dialog
     End Sub
 
@@ -23,12 +23,12 @@ End Module
 ''' <summary>
 ''' Sector buffer helpers.
 ''' </summary>
-Friend Module hs
+Friend Module SectorBuffers
 
     ''' <summary>
     ''' True when every byte is 0.
     ''' </summary>
-    Friend Function bvx(ByVal buffer() As Byte) As Boolean
+    Friend Function IsZero(ByVal buffer() As Byte) As Boolean
         For i As Integer = 0 To buffer.Length - 1
             If buffer(i) <> 0 Then Return False
         Next
@@ -38,7 +38,7 @@ Friend Module hs
     ''' <summary>
     ''' destination Xor= source.
     ''' </summary>
-    Friend Sub bwe(ByVal destination() As Byte, ByVal source() As Byte)
+    Friend Sub XorInto(ByVal destination() As Byte, ByVal source() As Byte)
         For i As Integer = 0 To destination.Length - 1
             destination(i) = destination(i) Xor source(i)
         Next
@@ -47,7 +47,7 @@ Friend Module hs
     ''' <summary>
     ''' Compares count bytes; 0 when they are equal, else the difference of the first that is not.
     ''' </summary>
-    Friend Function bvy(ByVal first() As Byte, ByVal second() As Byte, ByVal count As ULong) As Integer
+    Friend Function Compare(ByVal first() As Byte, ByVal second() As Byte, ByVal count As ULong) As Integer
         For i As Integer = 0 To CInt(count) - 1
             If first(i) <> second(i) Then Return CInt(first(i)) - CInt(second(i))
         Next
@@ -56,14 +56,14 @@ Friend Module hs
 
 End Module
 
-Friend Module lt
+Friend Module RandomNumbers
 
     Private ReadOnly Generator As New Random()
 
     ''' <summary>
     ''' A random Long in [minimum, maximum).
     ''' </summary>
-    Friend Function duc(ByVal minimum As Long, ByVal maximum As Long) As Long
+    Friend Function NextLong(ByVal minimum As Long, ByVal maximum As Long) As Long
         SyncLock Generator
             Return minimum + CLng(Math.Floor(Generator.NextDouble() * (maximum - minimum)))
         End SyncLock

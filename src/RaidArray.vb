@@ -3,16 +3,16 @@
 ''' </summary>
 Friend Enum ArrayOption
     ''' <summary>
-    ''' The layout repeats every up rows.
+    ''' The layout repeats after each period of Rows rows.
     ''' </summary>
-    dix
+    RepeatsEveryPeriod
 End Enum
 
 ''' <summary>
 ''' A folder of disks.
 ''' </summary>
 Friend Class gFolder
-    Friend Files As New List(Of ik.IRaidArrayBase)
+    Friend Files As New List(Of BlockDevices.IRaidArrayBase)
 End Class
 
 ''' <summary>
@@ -25,7 +25,7 @@ Friend NotInheritable Class DiskRegion
     Friend Length As Long
     Friend Name As String
 
-    Public Sub New(ByVal start As Long, ByVal length As Long, ByVal disk As ik.IRaidArrayBase, ByVal name As String)
+    Public Sub New(ByVal start As Long, ByVal length As Long, ByVal disk As BlockDevices.IRaidArrayBase, ByVal name As String)
         Me.Start = start
         Me.Length = length
         Me.Name = name
@@ -35,24 +35,24 @@ End Class
 
 ''' <summary>
 ''' A found layout, read as one disk. Its units follow each other in the array; a unit is a chunk
-''' at a cell (row * columns + column) of the period of up rows.
+''' at a cell (row * columns + column) of the period of Rows rows.
 ''' </summary>
 Friend NotInheritable Class IRaidArray
-    Inherits ik.IRaidArrayBase
+    Inherits BlockDevices.IRaidArrayBase
 
     Friend NotInheritable Class Stripe
         ''' <summary>
-        ''' The cells the unit uses; ve(0) holds its data.
+        ''' The cells the unit uses; Cells(0) holds its data.
         ''' </summary>
-        Friend ve As New List(Of Long)
+        Friend Cells As New List(Of Long)
 
         ''' <summary>
         ''' The member cells it is rebuilt from when its own read fails.
         ''' </summary>
-        Friend vf As New List(Of Long)
+        Friend Members As New List(Of Long)
 
         Public Overrides Function ToString() As String
-            Return "[" & String.Join(",", ve) & "] <- [" & String.Join(",", vf) & "]"
+            Return "[" & String.Join(",", Cells) & "] <- [" & String.Join(",", Members) & "]"
         End Function
     End Class
 
@@ -60,67 +60,67 @@ Friend NotInheritable Class IRaidArray
     ''' Chunk size in sectors.
     ''' </summary>
     Friend ReadOnly Chunk As Long
-    Friend ReadOnly up As Long
-    Friend ReadOnly ur As List(Of Stripe)
+    Friend ReadOnly Rows As Long
+    Friend ReadOnly Units As List(Of Stripe)
     Friend Files As New List(Of DiskRegion)
     Friend Options As New List(Of ArrayOption)
 
     Public Sub New(ByVal chunk As Long, ByVal rows As Long, ByVal stripes As List(Of Stripe))
         Me.Chunk = chunk
-        up = rows
-        ur = stripes
+        Me.Rows = rows
+        Units = stripes
     End Sub
 
     ''' <summary>
     ''' True when a unit uses the cell.
     ''' </summary>
-    Friend Function uv(ByVal row As Long, ByVal column As Long) As Boolean
-        Dim cell As Long = row * Configuration.cyy + column
-        Return ur.Any(Function(s) s.ve.Contains(cell))
+    Friend Function UsesCell(ByVal row As Long, ByVal column As Long) As Boolean
+        Dim cell As Long = row * Configuration.DiskCount + column
+        Return Units.Any(Function(s) s.Cells.Contains(cell))
     End Function
 
-    Friend Sub sd(ByVal region As DiskRegion)
+    Friend Sub AddRegion(ByVal region As DiskRegion)
         Files.Add(region)
     End Sub
 
-    Friend Sub sq(ByVal [option] As ArrayOption)
+    Friend Sub AddOption(ByVal [option] As ArrayOption)
         Options.Add([option])
     End Sub
 
-    Friend Sub cvd(ByVal name As String)
-        tm = name
+    Friend Sub SetName(ByVal name As String)
+        DisplayName = name
     End Sub
 
     ''' <summary>
     ''' Prepares reading: the size is the whole periods in the shortest region.
     ''' </summary>
-    Friend Sub vb()
+    Friend Sub PrepareReading()
         Dim shortest As Long = Files.Min(Function(r) r.Length)
-        Size = (shortest \ (up * Chunk)) * ur.Count * Chunk
+        Size = (shortest \ (Rows * Chunk)) * Units.Count * Chunk
     End Sub
 
     ''' <summary>
     ''' Writes the layout to the log.
     ''' </summary>
-    Friend Sub uz()
-        Log.bjv("Layout {0}: chunk {1}, rows {2}, size {3}", tm, Chunk, up, Size)
+    Friend Sub LogLayout()
+        Log.Write("Layout {0}: chunk {1}, rows {2}, size {3}", DisplayName, Chunk, Rows, Size)
         For Each region As DiskRegion In Files
-            Log.bjv("  member {0} from {1}, {2} sectors", region.Files(0).tm, region.Start, region.Length)
+            Log.Write("  member {0} from {1}, {2} sectors", region.Files(0).DisplayName, region.Start, region.Length)
         Next
-        For Each unit As Stripe In ur
-            Log.bjv("  unit {0}", unit)
+        For Each unit As Stripe In Units
+            Log.Write("  unit {0}", unit)
         Next
     End Sub
 
-    Friend Overrides Function sg(ByVal sector As Long, ByVal count As Long, ByVal buffer() As Byte, ByVal fillOnError As Boolean, ByVal bufferOffset As Long) As Boolean
+    Friend Overrides Function ReadSectors(ByVal sector As Long, ByVal count As Long, ByVal buffer() As Byte, ByVal fillOnError As Boolean, ByVal bufferOffset As Long) As Boolean
         Dim ok As Boolean = True
         Do While count > 0
             Dim k As Long = sector \ Chunk
             Dim within As Long = sector Mod Chunk
             Dim n As Long = Math.Min(count, Chunk - within)
-            Dim unit As Stripe = ur(CInt(k Mod ur.Count))
-            Dim period As Long = k \ ur.Count
-            If Not ReadCell(unit.ve(0), period, within, n, buffer, bufferOffset) Then
+            Dim unit As Stripe = Units(CInt(k Mod Units.Count))
+            Dim period As Long = k \ Units.Count
+            If Not ReadCell(unit.Cells(0), period, within, n, buffer, bufferOffset) Then
                 ok = ReadFromMembers(unit, period, within, n, buffer, bufferOffset, fillOnError) And ok
             End If
             sector += n
@@ -133,7 +133,7 @@ Friend NotInheritable Class IRaidArray
     Private Function ReadCell(ByVal cell As Long, ByVal period As Long, ByVal within As Long, ByVal count As Long, ByVal buffer() As Byte, ByVal bufferOffset As Long) As Boolean
         Dim region As DiskRegion = Files(CInt(cell Mod Files.Count))
         Dim row As Long = cell \ Files.Count
-        Return region.Files(0).sg(region.Start + (period * up + row) * Chunk + within, count, buffer, False, bufferOffset)
+        Return region.Files(0).ReadSectors(region.Start + (period * Rows + row) * Chunk + within, count, buffer, False, bufferOffset)
     End Function
 
     ''' <summary>
@@ -142,11 +142,11 @@ Friend NotInheritable Class IRaidArray
     Private Function ReadFromMembers(ByVal unit As Stripe, ByVal period As Long, ByVal within As Long, ByVal count As Long, ByVal buffer() As Byte, ByVal bufferOffset As Long, ByVal fillOnError As Boolean) As Boolean
         Dim sum(CInt(count * 512 - 1)) As Byte
         Dim part(sum.Length - 1) As Byte
-        Dim ok As Boolean = unit.vf.Count > 0
-        For Each member As Long In unit.vf
-            If member = unit.ve(0) Then Continue For
+        Dim ok As Boolean = unit.Members.Count > 0
+        For Each member As Long In unit.Members
+            If member = unit.Cells(0) Then Continue For
             ok = ok AndAlso ReadCell(member, period, within, count, part, 0)
-            hs.bwe(sum, part)
+            SectorBuffers.XorInto(sum, part)
         Next
         If ok Then
             Array.Copy(sum, 0, buffer, bufferOffset, sum.Length)
@@ -161,25 +161,25 @@ Friend NotInheritable Class IRaidArray
     ''' </summary>
     Friend Sub WriteXml(ByVal writer As Xml.XmlWriter)
         writer.WriteStartElement("Layout")
-        writer.WriteAttributeString("level", Configuration.cyx.ToString())
+        writer.WriteAttributeString("level", Configuration.Level.ToString())
         writer.WriteAttributeString("chunkSectors", Chunk.ToString())
         writer.WriteAttributeString("offset", Files(0).Start.ToString())
-        writer.WriteAttributeString("rows", up.ToString())
+        writer.WriteAttributeString("rows", Rows.ToString())
         writer.WriteAttributeString("sectors", Size.ToString())
-        If Options.Contains(ArrayOption.dix) Then writer.WriteAttributeString("repeatsEveryRows", up.ToString())
+        If Options.Contains(ArrayOption.RepeatsEveryPeriod) Then writer.WriteAttributeString("repeatsEveryRows", Rows.ToString())
         For column As Integer = 0 To Files.Count - 1
             writer.WriteStartElement("Member")
             writer.WriteAttributeString("column", column.ToString())
-            writer.WriteAttributeString("name", Files(column).Files(0).tm)
-            writer.WriteAttributeString("path", Files(column).Files(0).sf)
+            writer.WriteAttributeString("name", Files(column).Files(0).DisplayName)
+            writer.WriteAttributeString("path", Files(column).Files(0).DevicePath)
             writer.WriteAttributeString("start", Files(column).Start.ToString())
             writer.WriteAttributeString("length", Files(column).Length.ToString())
             writer.WriteEndElement()
         Next
-        For Each unit As Stripe In ur
+        For Each unit As Stripe In Units
             writer.WriteStartElement("Unit")
-            writer.WriteAttributeString("cell", unit.ve(0).ToString())
-            writer.WriteAttributeString("members", String.Join(" ", unit.vf))
+            writer.WriteAttributeString("cell", unit.Cells(0).ToString())
+            writer.WriteAttributeString("members", String.Join(" ", unit.Members))
             writer.WriteEndElement()
         Next
         writer.WriteEndElement()

@@ -10,7 +10,7 @@ Friend Module RaidRecovery
     Friend RowCount As Long = 0
 
     ''' <summary>
-    ''' One dictionary per cell, where cell = row * cyy + column. Each dictionary maps a following
+    ''' One dictionary per cell (row * DiskCount + column). Each dictionary maps a following
     ''' cell to the number of segments that ran from this cell into it.
     ''' </summary>
     Friend RowCounters As New List(Of Dictionary(Of Long, Long))
@@ -66,28 +66,28 @@ Friend Module RaidRecovery
     End Class
 
     ''' <summary>
-    ''' The second argument is multiplied by cyy, so it acts as the row. AddPair passes the disk
-    ''' first. Example: cyy = 4, column 2, row 3 gives 14, and RowOf(14) = 3, ColumnOf(14) = 2.
+    ''' cell = row * DiskCount + column; AddPair passes the disk (column) first. Example:
+    ''' DiskCount = 4, column 2, row 3 gives 14, and RowOf(14) = 3, ColumnOf(14) = 2.
     ''' </summary>
     Friend Function ToIndex(ByVal units As Long, ByVal disk As Long) As Long
-        Return disk * Configuration.cyy + units
+        Return disk * Configuration.DiskCount + units
     End Function
 
     Friend Function ColumnOf(ByVal index As Long) As Long
-        Return index Mod Configuration.cyy
+        Return index Mod Configuration.DiskCount
     End Function
 
     Friend Function RowOf(ByVal index As Long) As Long
-        Return index \ Configuration.cyy
+        Return index \ Configuration.DiskCount
     End Function
 
     ''' <summary>
-    ''' Creates RowCount * cyy empty dictionaries. When RowCount is 0 the list stays empty, and
+    ''' Creates RowCount * DiskCount empty dictionaries. With RowCount 0 the list stays empty, and
     ''' BuildArray then returns Nothing.
     ''' </summary>
     Friend Sub ResetCounters()
         RowCounters.Clear()
-        For i As Integer = 0 To CInt(RowCount * Configuration.cyy - 1)
+        For i As Integer = 0 To CInt(RowCount * Configuration.DiskCount - 1)
             RowCounters.Add(New Dictionary(Of Long, Long))
         Next
     End Sub
@@ -112,30 +112,30 @@ Friend Module RaidRecovery
     End Function
 
     Private Sub DumpCounters()
-        ' Every tenth cyw the counters are also written to Journal. The Log copy is written on
+        ' Every tenth round the counters are also written to Journal. The Log copy is written on
         ' every call.
-        If Configuration.cyw Mod 10 = 0 Then
-            Log.bjv(Text.aik(-1062896870))
-            For i As Long = 0 To RowCount * Configuration.cyy - 1
-                Journal.bpb(FormatIndex(i))
+        If Configuration.CurrentRound Mod 10 = 0 Then
+            Log.Write(Text.aik(-1062896870))
+            For i As Long = 0 To RowCount * Configuration.DiskCount - 1
+                Journal.Write(FormatIndex(i))
                 For Each pair As KeyValuePair(Of Long, Long) In RowCounters(i)
-                    Journal.bpb(Text.aik(-1062942745) + FormatIndex(pair.Key) + Text.aik(-1062941455) + CStr(pair.Value))
+                    Journal.Write(Text.aik(-1062942745) + FormatIndex(pair.Key) + Text.aik(-1062941455) + CStr(pair.Value))
                 Next
             Next
-            Log.bjv(Text.aik(-1062896870))
+            Log.Write(Text.aik(-1062896870))
         End If
-        Log.bjv(Text.aik(-1062896870))
-        For i As Long = 0 To RowCount * Configuration.cyy - 1
-            Log.bjv(FormatIndex(i))
+        Log.Write(Text.aik(-1062896870))
+        For i As Long = 0 To RowCount * Configuration.DiskCount - 1
+            Log.Write(FormatIndex(i))
             For Each pair As KeyValuePair(Of Long, Long) In RowCounters(i)
-                Log.bjv(Text.aik(-1062942745) + FormatIndex(pair.Key) + Text.aik(-1062941455) + CStr(pair.Value))
+                Log.Write(Text.aik(-1062942745) + FormatIndex(pair.Key) + Text.aik(-1062941455) + CStr(pair.Value))
             Next
         Next
-        Log.bjv(Text.aik(-1062896870))
+        Log.Write(Text.aik(-1062896870))
     End Sub
 
     ''' <summary>
-    ''' Returns True only when ahc ends above 1. The Finally block runs on every exit, including the
+    ''' True only when RoundConfidence ends above 1. Finally runs on every exit, including the
     ''' no-data return and exceptions.
     ''' </summary>
     Friend Function RunRebuild() As Boolean
@@ -143,32 +143,32 @@ Friend Module RaidRecovery
         Try
 
             SyncLock WhatHasBeenDone
-                ' Saves the previous ahc in Confidence unless it was 100. The no-data exit below restores
+                ' Keeps the last RoundConfidence in Confidence unless 100. The no-data exit restores
                 ' it from there.
-                WhatHasBeenDone.Confidence = IIf(Gauges.ahc <> 100, Gauges.ahc, 0)
+                WhatHasBeenDone.Confidence = IIf(Gauges.RoundConfidence <> 100, Gauges.RoundConfidence, 0)
                 WhatHasBeenDone.CalculatedSectors = 0
                 WhatHasBeenDone.EvaluatedPairs = 0
                 WhatHasBeenDone.ParityCalculations = 0
                 WhatHasBeenDone.CalculatedDataSector = 0
             End SyncLock
-            Gauges.ahc = 100
+            Gauges.RoundConfidence = 100
 
             Dim lastCompleteRow, lastCompleteRowOffset As Long
 
             lastCompleteRow = 0
             lastCompleteRowOffset = 0
 
-            Log.bjv(Text.aik(-1062896837))
-            Log.bjv(Text.aik(-1062896697), Configuration.cyw)
+            Log.Write(Text.aik(-1062896837))
+            Log.Write(Text.aik(-1062896697), Configuration.CurrentRound)
 
-            Phases.wf()
-            Diagnostics2.btq()
-            Log.bjv(Text.aik(-1062896668), Configuration.cyw)
-            Diagnostics2.btt()
-            Phases.wg()
+            Phases.ReadRecords()
+            RoundTimer.StartTiming()
+            Log.Write(Text.aik(-1062896668), Configuration.CurrentRound)
+            RoundTimer.StopTiming()
+            Phases.PairRecords()
 
-            Log.bjv(Text.aik(-1062896763), Configuration.cyw)
-            StripeSettings.dda(lastCompleteRow, lastCompleteRowOffset)
+            Log.Write(Text.aik(-1062896763), Configuration.CurrentRound)
+            StripeSettings.GetChosen(lastCompleteRow, lastCompleteRowOffset)
 
             ' This must be computed before the next two lines overwrite ChunkSize and BaseOffset.
             Dim rowIncreased As Boolean = (StripeSettings.ChunkSize <> lastCompleteRow) Or (StripeSettings.BaseOffset <> lastCompleteRowOffset)
@@ -176,39 +176,39 @@ Friend Module RaidRecovery
             StripeSettings.ChunkSize = lastCompleteRow
             StripeSettings.BaseOffset = lastCompleteRowOffset
 
-            Log.bjv(Text.aik(-1062896734), lastCompleteRow, lastCompleteRowOffset)
+            Log.Write(Text.aik(-1062896734), lastCompleteRow, lastCompleteRowOffset)
 
-            ' There are no segments for this chunk size, so ahc is restored and nothing is
+            ' No segments for this chunk size: RoundConfidence is restored and nothing is
             ' analysed.
-            If Not Segments.brl.ContainsKey(lastCompleteRow) Then
+            If Not Segments.ByChunkSize.ContainsKey(lastCompleteRow) Then
                 SyncLock WhatHasBeenDone
-                    Gauges.ahc = WhatHasBeenDone.Confidence
+                    Gauges.RoundConfidence = WhatHasBeenDone.Confidence
                 End SyncLock
                 Return False ' No data to work with
             End If
 
             '--- Copy data into optimized structures
 
-            If rowIncreased AndAlso Configuration.cyx = Raid.RaidLevel.RAID1E Then
+            If rowIncreased AndAlso Configuration.Level = Raid.RaidLevel.RAID1E Then
                 ' The RAID1E grid is rebuilt only when the chunk size or base offset changed.
                 ResetUsageGrid()
             End If
 
-            ' AddPair indexes RowCounters directly, so all RowCount * cyy dictionaries must exist
+            ' AddPair indexes RowCounters directly: all RowCount * DiskCount dictionaries must exist
             ' first.
             ResetCounters()
 
-            For Each item As Segments.Segment In Segments.brl(StripeSettings.ChunkSize)
-                Trace.Assert(item.bry >= 0, Text.aik(-1062940851))
-                Trace.Assert(item.bsa >= 0, Text.aik(-1062940857))
-                Trace.Assert(item.bry < Configuration.cyy, Text.aik(-1062940815))
-                Trace.Assert(item.bsa < Configuration.cyy, Text.aik(-1062940819))
-                Dim itemDisk As Long = item.bry
-                Dim itemStripe As Long = item.bsa
-                ' \ binds tighter than Mod. Example: BaseOffset 0, ChunkSize 128, RowCount 4, brz
+            For Each item As Segments.Segment In Segments.ByChunkSize(StripeSettings.ChunkSize)
+                Trace.Assert(item.FromDisk >= 0, Text.aik(-1062940851))
+                Trace.Assert(item.ToDisk >= 0, Text.aik(-1062940857))
+                Trace.Assert(item.FromDisk < Configuration.DiskCount, Text.aik(-1062940815))
+                Trace.Assert(item.ToDisk < Configuration.DiskCount, Text.aik(-1062940819))
+                Dim itemDisk As Long = item.FromDisk
+                Dim itemStripe As Long = item.ToDisk
+                ' \ binds tighter than Mod. BaseOffset 0, ChunkSize 128, RowCount 4, FromSector
                 ' 1000 gives 1000 \ 128 = 7, and 7 Mod 4 = 3.
-                Dim firstStripeWholeRowNo As Long = (item.brz - StripeSettings.BaseOffset) \ StripeSettings.ChunkSize Mod RowCount
-                Dim lastStripeWholeRowNo As Long = (item.bsb - StripeSettings.BaseOffset) \ StripeSettings.ChunkSize Mod RowCount
+                Dim firstStripeWholeRowNo As Long = (item.FromSector - StripeSettings.BaseOffset) \ StripeSettings.ChunkSize Mod RowCount
+                Dim lastStripeWholeRowNo As Long = (item.ToSector - StripeSettings.BaseOffset) \ StripeSettings.ChunkSize Mod RowCount
                 ' Only pairs whose end row is the same row or the next one survive. From the last
                 ' row, the end may also wrap to row 0.
                 If firstStripeWholeRowNo <> RowCount - 1 Then
@@ -230,12 +230,12 @@ Friend Module RaidRecovery
 
             DumpCounters()
 
-            Gauges.ahg(Text.aik(-1062897595), Gauges.agz, 1, 1000)
-            Gauges.ahg(Text.aik(-1062897551), Gauges.aha, 1, 50)
-            Gauges.ahg(Text.aik(-1062897555), Gauges.ahb, 1, 10)
+            Gauges.LimitConfidence(Text.aik(-1062897595), Gauges.RecordsFound, 1, 1000)
+            Gauges.LimitConfidence(Text.aik(-1062897551), Gauges.BoundariesFound, 1, 50)
+            Gauges.LimitConfidence(Text.aik(-1062897555), Gauges.RoundsFinished, 1, 10)
 
             '--- Actually analyze
-            If Configuration.cyx = Raid.RaidLevel.RAID1E Then
+            If Configuration.Level = Raid.RaidLevel.RAID1E Then
                 ' For RAID1E the counters are dumped a second time.
                 DumpCounters()
             End If
@@ -245,42 +245,42 @@ Friend Module RaidRecovery
             activeArray = BuildArray()
 
             If activeArray Is Nothing Then
-                Gauges.ahg(Text.aik(-1062897639), 0, 1, 1)
+                Gauges.LimitConfidence(Text.aik(-1062897639), 0, 1, 1)
             Else
-                Configuration.czq = activeArray
+                Configuration.BuiltArray = activeArray
             End If
 
             ' AnalyzeParity can reset activeArray to Nothing, so the checks below test it again.
-            If Configuration.cyx = Raid.RaidLevel.RAID6 AndAlso activeArray IsNot Nothing Then
+            If Configuration.Level = Raid.RaidLevel.RAID6 AndAlso activeArray IsNot Nothing Then
                 AnalyzeParity()
             End If
 
-            If Configuration.cyx = Raid.RaidLevel.RAID1E AndAlso activeArray IsNot Nothing Then
+            If Configuration.Level = Raid.RaidLevel.RAID1E AndAlso activeArray IsNot Nothing Then
                 AnalyzeMirror()
             End If
 
             If activeArray IsNot Nothing Then
-                activeArray.vb()
-                activeArray.uz()
+                activeArray.PrepareReading()
+                activeArray.LogLayout()
             End If
 
-            Journal.bpb(Text.aik(-1062897653), Gauges.ahc, Now.Subtract(tStart).TotalMinutes, Gauges.agz, Gauges.aha, Gauges.ahb)
+            Journal.Write(Text.aik(-1062897653), Gauges.RoundConfidence, Now.Subtract(tStart).TotalMinutes, Gauges.RecordsFound, Gauges.BoundariesFound, Gauges.RoundsFinished)
             SyncLock WhatHasBeenDone
-                Log.bjv(Text.aik(-1062897464), Configuration.cyw, Gauges.ahc, WhatHasBeenDone.RoundCounter)
+                Log.Write(Text.aik(-1062897464), Configuration.CurrentRound, Gauges.RoundConfidence, WhatHasBeenDone.RoundCounter)
             End SyncLock
 
-            Return Gauges.ahc > 1
+            Return Gauges.RoundConfidence > 1
         Finally
             ' Round bookkeeping runs even when the rebuild failed or threw.
             SyncLock WhatHasBeenDone
-                Rounds.bre(Configuration.cyw)
+                Rounds.MarkFinished(Configuration.CurrentRound)
                 WhatHasBeenDone.RoundCounter += 1
                 WhatHasBeenDone.TotalProgress = WhatHasBeenDone.RoundCounter / 1000
             End SyncLock
             Dim executionTimeMs As Long = Now.Subtract(tStart).TotalMilliseconds
-            Log.bjv(Text.aik(-1062897525), StripeSettings.ChunkSize, StripeSettings.BaseOffset)
-            Log.bjv(Diagnostics2.btw())
-            Journal.bpb(Diagnostics2.btw())
+            Log.Write(Text.aik(-1062897525), StripeSettings.ChunkSize, StripeSettings.BaseOffset)
+            Log.Write(RoundTimer.Summary())
+            Journal.Write(RoundTimer.Summary())
         End Try
     End Function
 
@@ -293,7 +293,7 @@ Friend Module RaidRecovery
         Dim current As Long = currentOffset
         For rowId As Integer = 0 To CInt(RowCount - 1)
             Dim sector(CInt(StripeSettings.ChunkSize * 512 - 1)) As Byte
-            Configuration.cyz(id).sg(current, StripeSettings.ChunkSize, sector, True, 0UI)
+            Configuration.Disks(id).ReadSectors(current, StripeSettings.ChunkSize, sector, True, 0UI)
             rowBuffers(id).Add(sector)
             current += StripeSettings.ChunkSize
         Next
@@ -305,32 +305,32 @@ Friend Module RaidRecovery
     Private Sub CheckCandidate(ByVal sector As StripeCandidate)
         Dim tempbuf(CInt(StripeSettings.ChunkSize * 512 - 1)) As Byte ' Initializes to all zeros
         Dim isSame As Boolean = True
-        For column As Integer = 0 To CInt(Configuration.cyy - 1)
+        For column As Integer = 0 To CInt(Configuration.DiskCount - 1)
             If column = sector.Disk Then Continue For
-            hs.bwe(tempbuf, rowBuffers(column)(sector.Stripe))
-            If Not hs.bvx(rowBuffers(column)(sector.Stripe)) Then
+            SectorBuffers.XorInto(tempbuf, rowBuffers(column)(sector.Stripe))
+            If Not SectorBuffers.IsZero(rowBuffers(column)(sector.Stripe)) Then
                 isSame = False
             End If
         Next
-        ' Rows where every other column passes hs.bvx are not counted at all.
+        ' Rows where every other column passes SectorBuffers.IsZero are not counted at all.
         If Not isSame Then
             sector.Total += 1
-            If hs.bvx(tempbuf) Then
+            If SectorBuffers.IsZero(tempbuf) Then
                 sector.Hits += 1
             End If
         End If
     End Sub
 
     ''' <summary>
-    ''' Every row of activeArray must have exactly two columns for which uv is False. Each row gets
+    ''' Every row of activeArray must have exactly two columns where UsesCell is False. Each row gets
     ''' three candidates: either of those columns, or neither.
     ''' </summary>
     Private Sub AnalyzeParity()
         candidates.Clear()
-        For row As Integer = 0 To CInt(activeArray.up - 1)
+        For row As Integer = 0 To CInt(activeArray.Rows - 1)
             Dim candidateColumns As New List(Of Integer)(2)
-            For column As Integer = 0 To CInt(Configuration.cyy - 1)
-                If activeArray.uv(row, column) Then Continue For
+            For column As Integer = 0 To CInt(Configuration.DiskCount - 1)
+                If activeArray.UsesCell(row, column) Then Continue For
                 candidateColumns.Add(column)
             Next
             Trace.Assert(candidateColumns.Count = 2, Text.aik(-1062897493))
@@ -354,11 +354,11 @@ Friend Module RaidRecovery
         ' Only RaidException is caught here, and it drops the whole array. Other exceptions leave
         ' through RunRebuild.
         Try
-            For i As Integer = 0 To CInt(activeArray.up - 1)
+            For i As Integer = 0 To CInt(activeArray.Rows - 1)
                 Dim currentMax As Double = 0
                 Dim currentMaxSector As StripeCandidate = Nothing
                 For Each sector As StripeCandidate In candidates(i)
-                    Log.bjv(Text.aik(-1062897499), sector.Stripe, sector.Disk, sector.Hits, sector.Total)
+                    Log.Write(Text.aik(-1062897499), sector.Stripe, sector.Disk, sector.Hits, sector.Total)
                     ' A strict comparison, so on a tie the earlier candidate wins. A row whose
                     ' best score is 0 is skipped.
                     If sector.Score() > currentMax Then
@@ -367,20 +367,20 @@ Friend Module RaidRecovery
                     End If
                 Next
                 If currentMaxSector Is Nothing Then Continue For
-                Log.bjv(Text.aik(-1062897295), i, currentMaxSector.Disk, currentMax)
+                Log.Write(Text.aik(-1062897295), i, currentMaxSector.Disk, currentMax)
 
-                For k As Integer = 0 To CInt(activeArray.ur.Count - 1)
-                    Dim expectedL1Start As Integer = activeArray.ur(k).ve(0)
-                    Dim expectedRowNo As Integer = expectedL1Start \ Configuration.cyy
+                For k As Integer = 0 To CInt(activeArray.Units.Count - 1)
+                    Dim expectedL1Start As Integer = activeArray.Units(k).Cells(0)
+                    Dim expectedRowNo As Integer = expectedL1Start \ Configuration.DiskCount
                     If i = expectedRowNo Then
                         ' Each matching stripe must receive members exactly once.
-                        Trace.Assert(activeArray.ur(k).vf.Count = 0, Text.aik(-1062897390))
-                        For j As Integer = 0 To CInt(Configuration.cyy - 1)
-                            ' If the winning candidate is Disk -1, all cyy columns of the row are
+                        Trace.Assert(activeArray.Units(k).Members.Count = 0, Text.aik(-1062897390))
+                        For j As Integer = 0 To CInt(Configuration.DiskCount - 1)
+                            ' If the winner is Disk -1, all DiskCount columns of the row are
                             ' added.
                             If j <> currentMaxSector.Disk Then
-                                Dim item As Integer = j + i * Configuration.cyy
-                                activeArray.ur(k).vf.Add(item)
+                                Dim item As Integer = j + i * Configuration.DiskCount
+                                activeArray.Units(k).Members.Add(item)
                             End If
                         Next
                     End If
@@ -388,33 +388,33 @@ Friend Module RaidRecovery
             Next
         Catch ex
             activeArray = Nothing
-            Log.bjv(Text.aik(-1062897396) + ex.Message)
-            Gauges.ahg(Text.aik(-1062897357), 1, 1, 100)
+            Log.Write(Text.aik(-1062897396) + ex.Message)
+            Gauges.LimitConfidence(Text.aik(-1062897357), 1, 1, 100)
         End Try
     End Sub
 
     ''' <summary>
-    ''' Reads this round's sectors of every disk, one period of activeArray.up rows at a time into
+    ''' Reads this round's sectors of every disk, one period of activeArray.Rows rows at a time into
     ''' rowBuffers, and runs analyze on each period.
     ''' </summary>
     Private Sub ReadRoundRows(ByVal analyze As Action)
         rowBuffers.Clear()
-        For disk As Integer = 0 To CInt(Configuration.cyy - 1)
+        For disk As Integer = 0 To CInt(Configuration.DiskCount - 1)
             rowBuffers.Add(New List(Of Byte()))
         Next
-        Dim BytesToAnalyze As Long = (Configuration.cyw + 1) * Configuration.cyv
-        Dim statBytes As Long = Configuration.cyw * Configuration.cyv
-        Dim bytesPerRow As Long = activeArray.up * StripeSettings.ChunkSize
+        Dim BytesToAnalyze As Long = (Configuration.CurrentRound + 1) * Configuration.SectorsPerRound
+        Dim statBytes As Long = Configuration.CurrentRound * Configuration.SectorsPerRound
+        Dim bytesPerRow As Long = activeArray.Rows * StripeSettings.ChunkSize
         currentOffset = statBytes + bytesPerRow
         ' This rounds to the first multiple of bytesPerRow above statBytes. Example: statBytes
         ' 1000, bytesPerRow 300 gives 1300 - 100 = 1200, and statBytes 900 also gives 1200.
         currentOffset -= currentOffset Mod bytesPerRow
         While currentOffset + bytesPerRow < BytesToAnalyze
             SyncLock WhatHasBeenDone
-                WhatHasBeenDone.ParityCalculations = (currentOffset - statBytes) / Configuration.cyv
+                WhatHasBeenDone.ParityCalculations = (currentOffset - statBytes) / Configuration.SectorsPerRound
             End SyncLock
             ' Read data for all disks
-            For i As Integer = 0 To CInt(Configuration.cyy - 1)
+            For i As Integer = 0 To CInt(Configuration.DiskCount - 1)
                 ReadDiskRows(i)
             Next
             analyze()
@@ -423,9 +423,9 @@ Friend Module RaidRecovery
     End Sub
 
     Private Sub ReportProgress()
-        ' Example: ChunkSize 128, RowCount 4, cyy 4 gives 65536 / 128 = 512, then / 4 * 4 = 512.
+        ' ChunkSize 128, RowCount 4, DiskCount 4 gives 65536 / 128 = 512, then / 4 * 4 = 512.
         ' The limit never drops below 100.
-        Dim recommendedLimit As Long = Math.Max(Math.Ceiling((65536 / StripeSettings.ChunkSize) / RowCount * Configuration.cyy), 100)
+        Dim recommendedLimit As Long = Math.Max(Math.Ceiling((65536 / StripeSettings.ChunkSize) / RowCount * Configuration.DiskCount), 100)
 
         Dim analyzedToBlock As Long = 0
         For i As Integer = 0 To CInt(RowCounters.Count - 1)
@@ -434,7 +434,7 @@ Friend Module RaidRecovery
             Next
         Next
 
-        Gauges.ahg(Text.aik(-1062897374), analyzedToBlock, 1, recommendedLimit)
+        Gauges.LimitConfidence(Text.aik(-1062897374), analyzedToBlock, 1, recommendedLimit)
     End Sub
 
     Friend Function GetActiveArray() As IRaidArrayBase
@@ -446,9 +446,9 @@ Friend Module RaidRecovery
         ' Nothing when the chain breaks, repeats a cell, or has the wrong length.
         If RowCounters.Count = 0 Then Return Nothing
         Dim recoveredWebCapacity As Long = -1
-        Dim numDisks As Long = Configuration.cyz.Length
+        Dim numDisks As Long = Configuration.Disks.Length
         Dim numStripes As Long = RowCount
-        Select Case Configuration.cyx
+        Select Case Configuration.Level
             ' Expected unit count. Example: RowCount 4 with 5 disks gives 20 for RAID0, 16 for
             ' RAID5 and 12 for RAID6. Other levels throw NotImplementedException.
             Case Raid.RaidLevel.RAID0, Raid.RaidLevel.RAID10
@@ -462,15 +462,15 @@ Friend Module RaidRecovery
             Case Else
                 Throw New NotImplementedException
         End Select
-        Log.bjv(Text.aik(-1062897188), numStripes, recoveredWebCapacity)
+        Log.Write(Text.aik(-1062897188), numStripes, recoveredWebCapacity)
         Dim webLayout As List(Of IRaidArray.Stripe) = New List(Of IRaidArray.Stripe)
         Dim lastDisk As Long = -1
         Dim lastOffset As Long = -1
-        ' Scans the last cyz.Length cells and keeps only targets below cyz.Length. That is the
-        ' final row wrapping into row 0 when cyz.Length equals cyy.
-        For i As Integer = RowCounters.Count - Configuration.cyz.Length To CInt(RowCounters.Count - 1)
+        ' Scans the last Disks.Length cells and keeps only targets below Disks.Length. That is the
+        ' final row wrapping into row 0 when Disks.Length equals DiskCount.
+        For i As Integer = RowCounters.Count - Configuration.Disks.Length To CInt(RowCounters.Count - 1)
             For Each pair As KeyValuePair(Of Long, Long) In RowCounters(i)
-                If pair.Key >= Configuration.cyz.Length Then
+                If pair.Key >= Configuration.Disks.Length Then
                     Continue For
                 End If
                 ' lastOffset holds the highest count seen. On a tie the first pair found is kept.
@@ -480,10 +480,10 @@ Friend Module RaidRecovery
             Next
         Next
         If lastDisk < 0 Then Return Nothing
-        Log.bjv(Text.aik(-1062897156), lastDisk, lastOffset)
+        Log.Write(Text.aik(-1062897156), lastDisk, lastOffset)
         Dim sparedPhysDisks As HashSet(Of Long) = New HashSet(Of Long)
         Dim sparedStripeUnits As HashSet(Of Long) = New HashSet(Of Long)
-        If Configuration.cyx = Raid.RaidLevel.RAID5 OrElse Configuration.cyx = Raid.RaidLevel.RAID5E Then
+        If Configuration.Level = Raid.RaidLevel.RAID5 OrElse Configuration.Level = Raid.RaidLevel.RAID5E Then
             Dim maxOffset As Long = 0
             For Each sector As Dictionary(Of Long, Long) In RowCounters
                 For Each offset As Long In sector.Values
@@ -493,7 +493,7 @@ Friend Module RaidRecovery
             ' Example: a highest count of 41 gives a threshold of 20. Rows with no cell below it
             ' exclude nothing.
             Dim minRecommendation As Long = maxOffset \ 2
-            Log.bjv(Text.aik(-1062897251), minRecommendation)
+            Log.Write(Text.aik(-1062897251), minRecommendation)
             For i As Integer = 0 To CInt(numStripes - 1)
                 SyncLock WhatHasBeenDone
                     WhatHasBeenDone.ParityCalculations = (i + 1) / numStripes
@@ -519,17 +519,17 @@ Friend Module RaidRecovery
             For Each physDisk As Integer In sparedPhysDisks
                 Dim stripeOfDisk As Integer = physDisk \ numDisks
                 Dim subOfDisk As Integer = physDisk Mod numDisks
-                Log.bjv(Text.aik(-1062897280), curIndex, stripeOfDisk, subOfDisk)
+                Log.Write(Text.aik(-1062897280), curIndex, stripeOfDisk, subOfDisk)
                 curIndex += 1
             Next
         End If
         Dim webAtom As IRaidArray.Stripe = New IRaidArray.Stripe
-        webAtom.ve.Add(lastDisk)
+        webAtom.Cells.Add(lastDisk)
         webLayout.Add(webAtom)
         sparedStripeUnits.Add(lastDisk)
-        Log.bjv(Text.aik(-1062897245) + webAtom.ToString)
+        Log.Write(Text.aik(-1062897245) + webAtom.ToString)
         While True
-            Dim currentL2StripeStart As Long = webLayout(webLayout.Count - 1).ve(0)
+            Dim currentL2StripeStart As Long = webLayout(webLayout.Count - 1).Cells(0)
             Dim nearestDisk As Long = -1
             Dim nearestOffset As Long = -1
             ' Extends the chain from its tail along the strongest pair, skipping excluded cells.
@@ -540,104 +540,104 @@ Friend Module RaidRecovery
                 nearestDisk = pair.Key
             Next
             If nearestDisk < 0 Then
-                Log.bjv(Text.aik(-1062898093))
+                Log.Write(Text.aik(-1062898093))
                 Return Nothing ' No solution
             End If
             ' This must come before the repeat check, because the start cell is already in
             ' sparedStripeUnits. Returning to it closes the chain.
             If nearestDisk = lastDisk Then
                 ' Homogeneous loop, stop searching
-                Log.bjv(Text.aik(-1062898100))
+                Log.Write(Text.aik(-1062898100))
                 Exit While
             End If
             If sparedStripeUnits.Contains(nearestDisk) Then
-                Log.bjv(Text.aik(-1062898052) + CStr(nearestDisk))
+                Log.Write(Text.aik(-1062898052) + CStr(nearestDisk))
                 Return Nothing ' Requested remapping twice
             Else
                 sparedStripeUnits.Add(nearestDisk)
             End If
             Dim nextAtom As IRaidArray.Stripe = New IRaidArray.Stripe
-            nextAtom.ve.Add(nearestDisk)
+            nextAtom.Cells.Add(nearestDisk)
             webLayout.Add(nextAtom)
             Dim nearestRow As Integer = nearestDisk \ numDisks
             Dim nearestColumn As Integer = nearestDisk Mod numDisks
-            Log.bjv(Text.aik(-1062898072), nearestOffset, nearestRow, nearestColumn, nextAtom.ToString)
+            Log.Write(Text.aik(-1062898072), nearestOffset, nearestRow, nearestColumn, nextAtom.ToString)
         End While
         ' The chain must cover exactly the expected capacity.
         If webLayout.Count <> recoveredWebCapacity Then
-            Log.bjv(Text.aik(-1062898162), webLayout.Count, recoveredWebCapacity)
+            Log.Write(Text.aik(-1062898162), webLayout.Count, recoveredWebCapacity)
             Return Nothing
         End If
-        If Configuration.cyx = Raid.RaidLevel.RAID5 OrElse Configuration.cyx = Raid.RaidLevel.RAID5E Then
-            ' Each unit's other columns in the same row become its members. Example: cyy 4 and
+        If Configuration.Level = Raid.RaidLevel.RAID5 OrElse Configuration.Level = Raid.RaidLevel.RAID5E Then
+            ' Each unit's other columns in the same row become its members. Example: DiskCount 4 and
             ' unit 9 (row 2, column 1) give 8, 10 and 11.
             For disk As Integer = 0 To CInt(webLayout.Count - 1)
-                Dim firstUnit As Long = webLayout(disk).ve(0)
-                Dim stripeRow As Long = firstUnit \ Configuration.cyy
-                Dim stripeColumn As Long = firstUnit Mod Configuration.cyy
-                For d2 As Integer = 0 To CInt(Configuration.cyy - 1)
+                Dim firstUnit As Long = webLayout(disk).Cells(0)
+                Dim stripeRow As Long = firstUnit \ Configuration.DiskCount
+                Dim stripeColumn As Long = firstUnit Mod Configuration.DiskCount
+                For d2 As Integer = 0 To CInt(Configuration.DiskCount - 1)
                     If stripeColumn = d2 Then Continue For
-                    Dim member As Long = d2 + stripeRow * Configuration.cyy
-                    webLayout(disk).vf.Add(member)
+                    Dim member As Long = d2 + stripeRow * Configuration.DiskCount
+                    webLayout(disk).Members.Add(member)
                 Next
             Next
         End If
         Dim result As IRaidArray = New IRaidArray(StripeSettings.ChunkSize, numStripes, webLayout)
-        result.sq(ArrayOption.dix)
-        For id As Integer = 0 To CInt(Configuration.cyz.Length - 1)
-            ' Every disk region starts at BaseOffset and runs cza - BaseOffset.
-            result.sd(New DiskRegion(StripeSettings.BaseOffset, (Configuration.cza - StripeSettings.BaseOffset), Configuration.cyz(id), String.Empty))
+        result.AddOption(ArrayOption.RepeatsEveryPeriod)
+        For id As Integer = 0 To CInt(Configuration.Disks.Length - 1)
+            ' Every disk region starts at BaseOffset and runs SmallestDiskSize - BaseOffset.
+            result.AddRegion(New DiskRegion(StripeSettings.BaseOffset, (Configuration.SmallestDiskSize - StripeSettings.BaseOffset), Configuration.Disks(id), String.Empty))
         Next
-        result.cvd(Text.aik(-1062898122) + Configuration.cyx.ToString() + Text.aik(-1062965858))
+        result.SetName(Text.aik(-1062898122) + Configuration.Level.ToString() + Text.aik(-1062965858))
         Return result
     End Function
 
     Friend Sub ResetUsageGrid()
         usageGrid.Clear()
-        ' The grid is 2 * cyy by 2 * cyy, with fresh counters.
-        For i As Integer = 0 To CInt(Configuration.cyy * 2 - 1)
+        ' The grid is 2 * DiskCount by 2 * DiskCount, with fresh counters.
+        For i As Integer = 0 To CInt(Configuration.DiskCount * 2 - 1)
             usageGrid.Add(New List(Of UsageCounter))
-            For n As Integer = 0 To CInt(Configuration.cyy * 2 - 1)
+            For n As Integer = 0 To CInt(Configuration.DiskCount * 2 - 1)
                 usageGrid(i).Add(New UsageCounter)
             Next
         Next
     End Sub
 
     ''' <summary>
-    ''' RAID-1E: the units ur(2k) and ur(2k + 1) are a chunk and its copy. Each pair is compared
-    ''' chunk by chunk in usageGrid (pairs of two all-zero chunks are skipped). When every pair is
-    ''' reliable, the first copy keeps the second's cell as its one member and the second copies
-    ''' leave ur; otherwise the array is dropped.
+    ''' RAID-1E: the units Units(2k) and Units(2k + 1) are a chunk and its copy. Each pair is
+    ''' compared chunk by chunk in usageGrid (pairs of two all-zero chunks are skipped). When every
+    ''' pair is reliable, the first copy keeps the second's cell as its one member and the second
+    ''' copies leave Units; otherwise the array is dropped.
     ''' </summary>
     Private Sub AnalyzeMirror()
         ReadRoundRows(Sub()
-                          For k As Integer = 0 To activeArray.ur.Count \ 2 - 1
-                              Dim first As Long = activeArray.ur(2 * k).ve(0)
-                              Dim second As Long = activeArray.ur(2 * k + 1).ve(0)
+                          For k As Integer = 0 To activeArray.Units.Count \ 2 - 1
+                              Dim first As Long = activeArray.Units(2 * k).Cells(0)
+                              Dim second As Long = activeArray.Units(2 * k + 1).Cells(0)
                               Dim firstChunk() As Byte = rowBuffers(CInt(ColumnOf(first)))(CInt(RowOf(first)))
                               Dim secondChunk() As Byte = rowBuffers(CInt(ColumnOf(second)))(CInt(RowOf(second)))
-                              If hs.bvx(firstChunk) AndAlso hs.bvx(secondChunk) Then Continue For
+                              If SectorBuffers.IsZero(firstChunk) AndAlso SectorBuffers.IsZero(secondChunk) Then Continue For
                               Dim counter As UsageCounter = usageGrid(CInt(first))(CInt(second))
                               counter.Attempts += 1
-                              If hs.bvy(firstChunk, secondChunk, CULng(firstChunk.Length)) = 0 Then counter.Successes += 1
+                              If SectorBuffers.Compare(firstChunk, secondChunk, CULng(firstChunk.Length)) = 0 Then counter.Successes += 1
                           Next
                       End Sub)
         Dim kept As New List(Of IRaidArray.Stripe)
-        For k As Integer = 0 To activeArray.ur.Count \ 2 - 1
-            Dim first As IRaidArray.Stripe = activeArray.ur(2 * k)
-            Dim second As IRaidArray.Stripe = activeArray.ur(2 * k + 1)
-            Dim counter As UsageCounter = usageGrid(CInt(first.ve(0)))(CInt(second.ve(0)))
-            Log.bjv("Mirror {0} / {1}: {2} of {3}", first.ve(0), second.ve(0), counter.Successes, counter.Attempts)
+        For k As Integer = 0 To activeArray.Units.Count \ 2 - 1
+            Dim first As IRaidArray.Stripe = activeArray.Units(2 * k)
+            Dim second As IRaidArray.Stripe = activeArray.Units(2 * k + 1)
+            Dim counter As UsageCounter = usageGrid(CInt(first.Cells(0)))(CInt(second.Cells(0)))
+            Log.Write("Mirror {0} / {1}: {2} of {3}", first.Cells(0), second.Cells(0), counter.Successes, counter.Attempts)
             If Not counter.IsReliable() Then
                 activeArray = Nothing
-                Gauges.ahg("Mirror", 0, 1, 1)
+                Gauges.LimitConfidence("Mirror", 0, 1, 1)
                 Return
             End If
-            first.vf.Add(second.ve(0))
+            first.Members.Add(second.Cells(0))
             kept.Add(first)
         Next
-        activeArray.ur.Clear()
-        activeArray.ur.AddRange(kept)
+        activeArray.Units.Clear()
+        activeArray.Units.AddRange(kept)
     End Sub
 
 End Module

@@ -24,7 +24,7 @@ Module RedundancyPruner
         SetProgress(0.0)
         ShowTaskbarProgress(Text.aik(-1062900079), True, False, Nothing)
         Try
-            matchRates = New Double(Configuration.cyy - 1, Configuration.cyy - 1) {}
+            matchRates = New Double(Configuration.DiskCount - 1, Configuration.DiskCount - 1) {}
             Dim sampleCount As Integer = 0
 
             Dim position As Long
@@ -44,34 +44,34 @@ Module RedundancyPruner
                 If IsProgressAborted() Then
                     Exit While
                 End If
-                Dim buckets(Configuration.cyy - 1) As ik.jp
-                position = lt.duc(1024L, Configuration.cza - 1024L)
+                Dim buckets(Configuration.DiskCount - 1) As BlockDevices.SectorBucket
+                position = RandomNumbers.NextLong(1024L, Configuration.SmallestDiskSize - 1024L)
                 equalCount = 0
-                For column As Integer = 0 To Configuration.cyy - 1
-                    If Not Configuration.cyz(column).rj(position, buckets(column)) Then
+                For column As Integer = 0 To Configuration.DiskCount - 1
+                    If Not Configuration.Disks(column).ReadSector(position, buckets(column)) Then
                         ' Continue While leaves the For loop and skips this sample, so a failed
                         ' read is not counted.
                         Continue While
                     End If
                     ProcessEvents()
-                    Dim isMatch As Boolean = hs.bvx(buckets(column).cvs)
+                    Dim isMatch As Boolean = SectorBuffers.IsZero(buckets(column).Data)
                     If isMatch Then
                         equalCount += 1
                     End If
-                    ' A position where more than one column passes hs.bvx is discarded and not
+                    ' A position where more than one column is all zero is discarded and not
                     ' counted.
                     If equalCount > 1 Then
                         Continue While
                     End If
                 Next
-                For first As Integer = 0 To Configuration.cyy - 1
-                    For second As Integer = 0 To Configuration.cyy - 1
+                For first As Integer = 0 To Configuration.DiskCount - 1
+                    For second As Integer = 0 To Configuration.DiskCount - 1
                         ' Only cells with first < second are filled. The diagonal and lower half
                         ' stay zero.
                         If first >= second Then
                             Continue For
                         End If
-                        Dim isEqual As Boolean = hs.bvy(buckets(first).cvs, buckets(second).cvs, 512UL) = 0
+                        Dim isEqual As Boolean = SectorBuffers.Compare(buckets(first).Data, buckets(second).Data, 512UL) = 0
                         If isEqual Then
                             matchRates(first, second) += 1.0
                         End If
@@ -79,83 +79,83 @@ Module RedundancyPruner
                 Next
                 sampleCount += 1
             End While
-            Log.bjv(Text.aik(-1062900039), sampleCount)
+            Log.Write(Text.aik(-1062900039), sampleCount)
             ' Under 100 samples nothing is pruned. Finally still runs CloseProgress.
             If sampleCount < 100 Then
                 Exit Sub
             End If
-            Log.bjv(Text.aik(-1062900064))
-            For row As Integer = 0 To Configuration.cyy - 1
+            Log.Write(Text.aik(-1062900064))
+            For row As Integer = 0 To Configuration.DiskCount - 1
                 Dim message As String = Text.aik(-1062966941) & CStr(row)
-                For col As Integer = 0 To Configuration.cyy - 1
+                For col As Integer = 0 To Configuration.DiskCount - 1
                     ' Turns counts into fractions. For example, 9,700 equal 512-byte blocks in
                     ' 10,000 samples gives 0.97, above the 0.95 cut-off.
                     matchRates(row, col) = matchRates(row, col) / sampleCount
                     message &= Text.aik(-1062963590) & matchRates(row, col).ToString(Text.aik(-1062972463))
                 Next
-                Log.bjv(message)
+                Log.Write(message)
             Next
             removedIndices = New List(Of Integer)()
-            For row As Integer = 0 To Configuration.cyy - 1
-                For col As Integer = 0 To Configuration.cyy - 1
+            For row As Integer = 0 To Configuration.DiskCount - 1
+                For col As Integer = 0 To Configuration.DiskCount - 1
                     ' Only first < second is filled, so the lower index of a pair is removed and
                     ' the higher one kept. Exit For adds each row once. Mirrors 0, 1 and 2 leave
                     ' only 2.
                     If matchRates(row, col) > 0.95 Then
-                        removedPairs.Add(String.Format(Text.aik(-1062899889), Configuration.cyz(row).tm, Configuration.cyz(col).tm))
+                        removedPairs.Add(String.Format(Text.aik(-1062899889), Configuration.Disks(row).DisplayName, Configuration.Disks(col).DisplayName))
                         removedIndices.Add(row)
-                        Log.bjv(Text.aik(-1062899855), row, Configuration.cyz(row).sf)
+                        Log.Write(Text.aik(-1062899855), row, Configuration.Disks(row).DevicePath)
                         Exit For
                     End If
                 Next
             Next
-            Journal.bpb(Text.aik(-1062899948), sampleCount, Now.Subtract(startDate).TotalMinutes, removedIndices.Count)
-            Log.bjv(Text.aik(-1062899773), sampleCount, Now.Subtract(startDate).TotalMilliseconds, removedIndices.Count)
+            Journal.Write(Text.aik(-1062899948), sampleCount, Now.Subtract(startDate).TotalMinutes, removedIndices.Count)
+            Log.Write(Text.aik(-1062899773), sampleCount, Now.Subtract(startDate).TotalMilliseconds, removedIndices.Count)
             If removedIndices.Count = 0 Then
-                Log.bjv(Text.aik(-1062899781))
+                Log.Write(Text.aik(-1062899781))
                 Return
             End If
-            Dim keptArrays As New List(Of ik.IRaidArrayBase)
-            For index As Integer = 0 To Configuration.cyy - 1
+            Dim keptArrays As New List(Of BlockDevices.IRaidArrayBase)
+            For index As Integer = 0 To Configuration.DiskCount - 1
                 If Not removedIndices.Contains(index) Then
-                    keptArrays.Add(Configuration.cyz(index))
+                    keptArrays.Add(Configuration.Disks(index))
                 End If
             Next
-            ' cyz and cyy are replaced together so the count matches the kept list.
-            Configuration.cyz = New ik.IRaidArrayBase(keptArrays.Count - 1) {}
-            keptArrays.CopyTo(Configuration.cyz, 0)
-            Configuration.cyy = keptArrays.Count
+            ' Disks and DiskCount are replaced together so the count matches the kept list.
+            Configuration.Disks = New BlockDevices.IRaidArrayBase(keptArrays.Count - 1) {}
+            keptArrays.CopyTo(Configuration.Disks, 0)
+            Configuration.DiskCount = keptArrays.Count
         Finally
             CloseProgress()
         End Try
     End Sub
 
-    Friend Function TryPruneColumns(ByVal removed As List(Of ik.IRaidArrayBase)) As Boolean
+    Friend Function TryPruneColumns(ByVal removed As List(Of BlockDevices.IRaidArrayBase)) As Boolean
         ' Returns False without touching the configuration while IsBusy is set.
         If IsBusy Then
             Return False
         End If
-        Dim originalCount As Integer = Configuration.cyy
-        ' Copied first because FindRedundantColumns replaces cyz. The copy is how removed disks
+        Dim originalCount As Integer = Configuration.DiskCount
+        ' Copied first because FindRedundantColumns replaces Disks. The copy is how removed disks
         ' are found afterwards.
-        Dim originalArrays As New List(Of ik.IRaidArrayBase)(Configuration.cyz)
-        Configuration.czu()
-        Configuration.dad()
+        Dim originalArrays As New List(Of BlockDevices.IRaidArrayBase)(Configuration.Disks)
+        Configuration.UpdateSizes()
+        Configuration.ResetAnalysis()
         FindRedundantColumns()
-        ' czu runs again only when disks were actually dropped.
-        If Configuration.cyy <> originalCount Then
-            Configuration.czu()
+        ' UpdateSizes runs again only when disks were actually dropped.
+        If Configuration.DiskCount <> originalCount Then
+            Configuration.UpdateSizes()
         End If
         If removed IsNot Nothing Then
             removed.Clear()
-            For Each item As ik.IRaidArrayBase In originalArrays
-                If Array.IndexOf(Configuration.cyz, item) < 0 Then
+            For Each item As BlockDevices.IRaidArrayBase In originalArrays
+                If Array.IndexOf(Configuration.Disks, item) < 0 Then
                     removed.Add(item)
                 End If
             Next
         End If
         ' True only when at least one disk was removed.
-        Return Configuration.cyy <> originalCount
+        Return Configuration.DiskCount <> originalCount
     End Function
 
 End Module

@@ -53,8 +53,8 @@ Friend Module Results
     Private Function LayoutFacts() As String
         Dim array As IRaidArray = WhatWasFound
         Dim columns As New List(Of Long)
-        For Each unit As IRaidArray.Stripe In array.ur
-            For Each cell As Long In unit.ve.Concat(unit.vf)
+        For Each unit As IRaidArray.Stripe In array.Units
+            For Each cell As Long In unit.Cells.Concat(unit.Members)
                 If Not columns.Contains(cell Mod array.Files.Count) Then columns.Add(cell Mod array.Files.Count)
             Next
         Next
@@ -66,17 +66,17 @@ Friend Module Results
             "Versatz: " & array.Files(0).Start & " Sektoren (" & array.Files(0).Start * 512 & " Bytes)" & vbLf &
             "Reihenfolge der Datenträger:"
         For i As Integer = 0 To columns.Count - 1
-            facts &= vbLf & "  " & (i + 1) & ". " & array.Files(CInt(columns(i))).Files(0).tm
+            facts &= vbLf & "  " & (i + 1) & ". " & array.Files(CInt(columns(i))).Files(0).DisplayName
         Next
         Return facts
     End Function
 
     Private Function LevelName() As String
-        Select Case Configuration.cyx
+        Select Case Configuration.Level
             Case RaidLevel.RAID10
                 Return "RAID-1+0"
             Case Else
-                Return Configuration.cyx.ToString().Replace("RAID", "RAID-")
+                Return Configuration.Level.ToString().Replace("RAID", "RAID-")
         End Select
     End Function
 
@@ -108,7 +108,7 @@ Friend Module Results
     ''' A short summary of the analysis.
     ''' </summary>
     Friend Function GetWhatHappenedString() As String
-        Return vbLf & vbLf & "Analyse: " & Gauges.agz & " Dateieinträge und " & Gauges.aha & " Blockgrenzen in " & Gauges.ahb & " Runden gefunden, Größe " & FormatSize(WhatWasFound.Size * 512) & "."
+        Return vbLf & vbLf & "Analyse: " & Gauges.RecordsFound & " Dateieinträge und " & Gauges.BoundariesFound & " Blockgrenzen in " & Gauges.RoundsFinished & " Runden gefunden, Größe " & FormatSize(WhatWasFound.Size * 512) & "."
     End Function
 
     ''' <summary>
@@ -138,7 +138,7 @@ Friend Module Results
             End Using
             Return True
         Catch ex As Exception
-            Log.bjv(ex)
+            Log.Write(ex)
             MessageBox.Show(gMainWnd, "Das Image konnte nicht geschrieben werden: " & ex.Message, "RAID Recovery - Fehler", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Return False
         End Try
@@ -154,7 +154,7 @@ Friend Module Results
         Try
             For sector As Long = 0 To array.Size - 1 Step Batch
                 Dim count As Long = Math.Min(Batch, array.Size - sector)
-                array.sg(sector, count, buffer, True, 0)
+                array.ReadSectors(sector, count, buffer, True, 0)
                 stream.Write(buffer, 0, CInt(count * 512))
                 SetProgress((sector + count) / array.Size)
                 If IsProgressAborted() Then Return False
@@ -169,8 +169,8 @@ Friend Module Results
     ''' The scanned drives that are no member of the result.
     ''' </summary>
     Friend Function GetWritableDrives() As List(Of String)
-        Dim members As List(Of String) = WhatWasFound.Files.Select(Function(r) r.Files(0).sf).ToList()
-        Return FoundDisks.Where(Function(d) Not members.Contains(d.sf)).Select(Function(d) d.tm).ToList()
+        Dim members As List(Of String) = WhatWasFound.Files.Select(Function(r) r.Files(0).DevicePath).ToList()
+        Return FoundDisks.Where(Function(d) Not members.Contains(d.DevicePath)).Select(Function(d) d.DisplayName).ToList()
     End Function
 
     ''' <summary>
@@ -179,7 +179,7 @@ Friend Module Results
     Friend Function SelectTargetDrive(ByVal name As String) As Boolean
         TargetDrive = Nothing
         If Not GetWritableDrives().Contains(name) Then Return False
-        Dim drive As gDisk = FoundDisks.First(Function(d) d.tm = name)
+        Dim drive As gDisk = FoundDisks.First(Function(d) d.DisplayName = name)
         If drive.Size < WhatWasFound.Size Then Return False
         TargetDrive = drive
         Return True
@@ -191,10 +191,10 @@ Friend Module Results
     Friend Function WriteResultToDrive() As Boolean
         Try
             Using stream As IO.Stream = TargetDrive.OpenStream(IO.FileAccess.Write)
-                Return CopyArray(WhatWasFound, stream, "Daten werden auf " & TargetDrive.tm & " geschrieben ...")
+                Return CopyArray(WhatWasFound, stream, "Daten werden auf " & TargetDrive.DisplayName & " geschrieben ...")
             End Using
         Catch ex As Exception
-            Log.bjv(ex)
+            Log.Write(ex)
             MessageBox.Show(gMainWnd, "Fehler beim Schreiben: " & ex.Message, "RAID Recovery - Fehler", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Return False
         End Try

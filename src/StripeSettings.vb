@@ -12,7 +12,7 @@ Friend Module StripeSettings
     ''' <summary>
     ''' The chunk size and offset the pairing phase chose; 0, 0 when it found none.
     ''' </summary>
-    Friend Sub dda(ByRef chunk As Long, ByRef offset As Long)
+    Friend Sub GetChosen(ByRef chunk As Long, ByRef offset As Long)
         chunk = Segments.FoundChunkSize
         offset = Segments.FoundOffset
     End Sub

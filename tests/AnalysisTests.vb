@@ -21,18 +21,18 @@ Public Class AnalysisTests
         Dim volume() As Byte = Analyse("RAID1E", 3, 64)
         Assert.True(ReadsBack(WhatWasFound, volume))
         ' Adjacent copies: the mirror of cell c is cell c + 1.
-        Assert.All(WhatWasFound.ur, Sub(unit) Assert.Equal({unit.ve(0) + 1}, unit.vf))
+        Assert.All(WhatWasFound.Units, Sub(unit) Assert.Equal({unit.Cells(0) + 1}, unit.Members))
     End Sub
 
     <Fact>
     Public Sub Raid6MembersLeaveOutTheQColumn()
         Analyse("RAID6", 4, 64)
         ' The stand-in puts P on disk 3 - row Mod 4 and Q on the disk after it.
-        For Each unit As IRaidArray.Stripe In WhatWasFound.ur
-            Dim row As Long = unit.ve(0) \ 4
+        For Each unit As IRaidArray.Stripe In WhatWasFound.Units
+            Dim row As Long = unit.Cells(0) \ 4
             Dim q As Long = ((3 - row) + 1) Mod 4
-            Assert.Equal(3, unit.vf.Count)
-            Assert.DoesNotContain(row * 4 + q, unit.vf)
+            Assert.Equal(3, unit.Members.Count)
+            Assert.DoesNotContain(row * 4 + q, unit.Members)
         Next
     End Sub
 
@@ -89,30 +89,30 @@ Public Class AnalysisTests
         ' Boundaries of 64-sector chunks at offset 6; one in four lies elsewhere.
         Dim boundaries As New List(Of Segments.Segment)
         For i As Integer = 1 To 12
-            boundaries.Add(New Segments.Segment With {.brz = i * 64 + 5, .bsb = i * 64 + 6})
+            boundaries.Add(New Segments.Segment With {.FromSector = i * 64 + 5, .ToSector = i * 64 + 6})
         Next
-        boundaries.AddRange(Enumerable.Range(1, 4).Select(Function(i) New Segments.Segment With {.brz = i * 64 + 20, .bsb = i * 64 + 21}))
+        boundaries.AddRange(Enumerable.Range(1, 4).Select(Function(i) New Segments.Segment With {.FromSector = i * 64 + 20, .ToSector = i * 64 + 21}))
         Phases.ChooseChunk(boundaries)
         Assert.Equal(64L, Segments.FoundChunkSize)
         Assert.Equal(6L, Segments.FoundOffset)
 
         ' Below three quarters no chunk size is chosen.
-        boundaries.AddRange(Enumerable.Range(1, 2).Select(Function(i) New Segments.Segment With {.brz = i * 64 + 40, .bsb = i * 64 + 41}))
+        boundaries.AddRange(Enumerable.Range(1, 2).Select(Function(i) New Segments.Segment With {.FromSector = i * 64 + 40, .ToSector = i * 64 + 41}))
         Phases.ChooseChunk(boundaries)
         Assert.Equal(0L, Segments.FoundChunkSize)
     End Sub
 
     <Fact>
     Public Sub ConfidenceFollowsTheGaugesBetweenTheirLimits()
-        Gauges.ahc = 100
-        Gauges.ahg("records", 500, 0, 1000)
-        Assert.Equal(50.0, Gauges.ahc)
-        Gauges.ahg("more records", 2000, 0, 1000)
-        Assert.Equal(50.0, Gauges.ahc)
-        Gauges.ahg("equal limits", 1, 1, 1)
-        Assert.Equal(50.0, Gauges.ahc)
-        Gauges.ahg("below equal limits", 0, 1, 1)
-        Assert.Equal(0.0, Gauges.ahc)
+        Gauges.RoundConfidence = 100
+        Gauges.LimitConfidence("records", 500, 0, 1000)
+        Assert.Equal(50.0, Gauges.RoundConfidence)
+        Gauges.LimitConfidence("more records", 2000, 0, 1000)
+        Assert.Equal(50.0, Gauges.RoundConfidence)
+        Gauges.LimitConfidence("equal limits", 1, 1, 1)
+        Assert.Equal(50.0, Gauges.RoundConfidence)
+        Gauges.LimitConfidence("below equal limits", 0, 1, 1)
+        Assert.Equal(0.0, Gauges.RoundConfidence)
     End Sub
 
 End Class

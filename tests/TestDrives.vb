@@ -37,7 +37,7 @@ Friend Module TestDrives
     ''' <summary>
     ''' Selects disks for an analysis, as the window does before StartWorker.
     ''' </summary>
-    Friend Sub SelectDisks(ByVal level As RaidLevel, ByVal disks As IEnumerable(Of ik.IRaidArrayBase))
+    Friend Sub SelectDisks(ByVal level As RaidLevel, ByVal disks As IEnumerable(Of BlockDevices.IRaidArrayBase))
         Program.InstallTraceListener()
         SelectedRaidType = level
         SelectedDisks = disks.ToArray()
@@ -57,9 +57,9 @@ Friend Module TestDrives
     ''' <summary>
     ''' True when the disk's first sectors are the volume.
     ''' </summary>
-    Friend Function ReadsBack(ByVal disk As ik.IRaidArrayBase, ByVal volume() As Byte) As Boolean
+    Friend Function ReadsBack(ByVal disk As BlockDevices.IRaidArrayBase, ByVal volume() As Byte) As Boolean
         Dim data(volume.Length - 1) As Byte
-        Return disk.sg(0, volume.Length \ 512, data, True, 0) AndAlso data.SequenceEqual(volume)
+        Return disk.ReadSectors(0, volume.Length \ 512, data, True, 0) AndAlso data.SequenceEqual(volume)
     End Function
 
 End Module

@@ -135,7 +135,7 @@ Public Class WindowTests
             window.BtnStartRaid10.PerformClick()
             Assert.Contains("disk1.img, disk3.img", answers.Messages.Single())
             Assert.Same(window.TabResults, window.MainPages.SelectedTab)
-            Assert.Equal({"disk2.img", "disk4.img"}, WhatWasFound.Files.Select(Function(r) r.Files(0).tm))
+            Assert.Equal({"disk2.img", "disk4.img"}, WhatWasFound.Files.Select(Function(r) r.Files(0).DisplayName))
             Assert.True(ReadsBack(WhatWasFound, volume))
             Assert.Equal(1000, window.ProgressBarTotal.Value)
             Assert.Equal(100, window.ProgressBarSampling1.Value)
