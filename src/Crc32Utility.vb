@@ -25,10 +25,10 @@ Friend Module Crc32Utility
             Initialize()
         End Sub
 
-        Public Sub New(ByVal seed As Integer)
+        Public Sub New(ByVal polynomial As Integer)
             HashSizeValue = 32
             ' Must be set before Initialize, which builds the table from it.
-            polynomialValue = seed
+            polynomialValue = polynomial
             Initialize()
         End Sub
 

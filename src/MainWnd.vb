@@ -87,7 +87,7 @@ Public Class MainWnd
         Me.TimerDelayedStart.Enabled = True
     End Sub
 
-    Private Sub LinkLabelHome_LinkClicked(ByVal sender As System.Object, ByVal e As System.Windows.Forms.LinkClickedEventArgs) Handles RichTextResults.LinkClicked
+    Private Sub RichTextResults_LinkClicked(ByVal sender As System.Object, ByVal e As System.Windows.Forms.LinkClickedEventArgs) Handles RichTextResults.LinkClicked
         OpenBrowser(Me, e.LinkText)
     End Sub
 
@@ -233,7 +233,7 @@ Public Class MainWnd
         End If
     End Sub
 
-    Sub LoadFileAsStrip2(ByVal s As String)
+    Sub LoadImageFile(ByVal s As String)
         Dim Img As gImageFile
         Try
             Img = New gImageFile(s)
@@ -248,12 +248,12 @@ Public Class MainWnd
         NewLvItem.Checked = True
     End Sub
 
-    Sub sbLoadFileAs(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mOpenImage.Click
+    Sub mOpenImage_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mOpenImage.Click
         If Not OpenFileDialogImage.ShowDialog = DialogResult.OK Then Exit Sub
 
         For Each f In OpenFileDialogImage.FileNames
             ' Each file loads on its own, so one failure does not stop the rest.
-            LoadFileAsStrip2(f)
+            LoadImageFile(f)
         Next
     End Sub
 
@@ -362,7 +362,7 @@ Public Class MainWnd
         End If
     End Sub
 
-    Private Sub BtnCopyModus(ByVal sender As Object, ByVal e As EventArgs) Handles BtnCopyInstructions.Click
+    Private Sub BtnCopyInstructions_Click(ByVal sender As Object, ByVal e As EventArgs) Handles BtnCopyInstructions.Click
         WriteToLog("CopyModus", Me.TabControlInstructions.SelectedTab.Text, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
         ' Each instruction tab holds one RichTextBox as its first control.
         Dim s As RichTextBox = CType(TabControlInstructions.SelectedTab.Controls(0), RichTextBox)
@@ -373,7 +373,7 @@ Public Class MainWnd
         LayoutChangedByUser = False
     End Sub
 
-    Private Sub sbSaveLayoutToNewFileAs(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mCreateDiskImage.Click
+    Private Sub mCreateDiskImage_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mCreateDiskImage.Click
         If Not SaveFileDialogImage.ShowDialog = DialogResult.OK Then Exit Sub
 
         ' mCreateDiskImage is enabled only while exactly one item is selected, so SelectedItems(0)
@@ -385,12 +385,12 @@ Public Class MainWnd
             Dim fs As New IO.FileStream(SaveFileDialogImage.FileName, IO.FileMode.Create)
             Using fs
                 SetProgress(0)
-                Dim FileDesriptiom As String = String.Empty
+                Dim FileDescription As String = String.Empty
                 If TypeOf dsk Is gDiskImage Then
-                    Dim Ds2test As gDiskImage = CType(dsk, gDiskImage)
-                    FileDesriptiom = ": " & Ds2test.GetInfoString & " - " & Ds2test.GetFileName
+                    Dim DiskImage As gDiskImage = CType(dsk, gDiskImage)
+                    FileDescription = ": " & DiskImage.GetInfoString & " - " & DiskImage.GetFileName
                 End If
-                ShowTaskbarProgress("Image wird erstellt" & FileDesriptiom & " ...", True, True, Nothing)
+                ShowTaskbarProgress("Image wird erstellt" & FileDescription & " ...", True, True, Nothing)
                 Try
                     ' bytesCopied counts 512-byte sectors, not bytes. The loop runs dsk.Size
                     ' times, so the file holds dsk.Size * 512 bytes; for example, Size 2048 gives
@@ -415,7 +415,7 @@ Public Class MainWnd
             MessageBox.Show(Me, "Das Image konnte nicht erstellt werden.", "RAID Recovery - Fehler", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Exit Sub
         End Try
-        LoadFileAsStrip2(SaveFileDialogImage.FileName)
+        LoadImageFile(SaveFileDialogImage.FileName)
     End Sub
 
     Private Sub ListViewDisks_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ListViewDisks.SelectedIndexChanged

@@ -69,8 +69,8 @@ Friend Module RaidRecovery
     ''' cell = row * DiskCount + column; AddPair passes the disk (column) first. Example:
     ''' DiskCount = 4, column 2, row 3 gives 14, and RowOf(14) = 3, ColumnOf(14) = 2.
     ''' </summary>
-    Friend Function ToIndex(ByVal units As Long, ByVal disk As Long) As Long
-        Return disk * Configuration.DiskCount + units
+    Friend Function ToIndex(ByVal column As Long, ByVal row As Long) As Long
+        Return row * Configuration.DiskCount + column
     End Function
 
     Friend Function ColumnOf(ByVal index As Long) As Long
@@ -153,10 +153,10 @@ Friend Module RaidRecovery
             End SyncLock
             Gauges.RoundConfidence = 100
 
-            Dim lastCompleteRow, lastCompleteRowOffset As Long
+            Dim chosenChunk, chosenOffset As Long
 
-            lastCompleteRow = 0
-            lastCompleteRowOffset = 0
+            chosenChunk = 0
+            chosenOffset = 0
 
             Log.Write(Text.aik(-1062896837))
             Log.Write(Text.aik(-1062896697), Configuration.CurrentRound)
@@ -168,19 +168,19 @@ Friend Module RaidRecovery
             Phases.PairRecords()
 
             Log.Write(Text.aik(-1062896763), Configuration.CurrentRound)
-            StripeSettings.GetChosen(lastCompleteRow, lastCompleteRowOffset)
+            StripeSettings.GetChosen(chosenChunk, chosenOffset)
 
             ' This must be computed before the next two lines overwrite ChunkSize and BaseOffset.
-            Dim rowIncreased As Boolean = (StripeSettings.ChunkSize <> lastCompleteRow) Or (StripeSettings.BaseOffset <> lastCompleteRowOffset)
+            Dim chunkChanged As Boolean = (StripeSettings.ChunkSize <> chosenChunk) Or (StripeSettings.BaseOffset <> chosenOffset)
 
-            StripeSettings.ChunkSize = lastCompleteRow
-            StripeSettings.BaseOffset = lastCompleteRowOffset
+            StripeSettings.ChunkSize = chosenChunk
+            StripeSettings.BaseOffset = chosenOffset
 
-            Log.Write(Text.aik(-1062896734), lastCompleteRow, lastCompleteRowOffset)
+            Log.Write(Text.aik(-1062896734), chosenChunk, chosenOffset)
 
             ' No segments for this chunk size: RoundConfidence is restored and nothing is
             ' analysed.
-            If Not Segments.ByChunkSize.ContainsKey(lastCompleteRow) Then
+            If Not Segments.ByChunkSize.ContainsKey(chosenChunk) Then
                 SyncLock WhatHasBeenDone
                     Gauges.RoundConfidence = WhatHasBeenDone.Confidence
                 End SyncLock
@@ -189,7 +189,7 @@ Friend Module RaidRecovery
 
             '--- Copy data into optimized structures
 
-            If rowIncreased AndAlso Configuration.Level = Raid.RaidLevel.RAID1E Then
+            If chunkChanged AndAlso Configuration.Level = Raid.RaidLevel.RAID1E Then
                 ' The RAID1E grid is rebuilt only when the chunk size or base offset changed.
                 ResetUsageGrid()
             End If
@@ -203,8 +203,8 @@ Friend Module RaidRecovery
                 Trace.Assert(item.ToDisk >= 0, Text.aik(-1062940857))
                 Trace.Assert(item.FromDisk < Configuration.DiskCount, Text.aik(-1062940815))
                 Trace.Assert(item.ToDisk < Configuration.DiskCount, Text.aik(-1062940819))
-                Dim itemDisk As Long = item.FromDisk
-                Dim itemStripe As Long = item.ToDisk
+                Dim fromDisk As Long = item.FromDisk
+                Dim toDisk As Long = item.ToDisk
                 ' \ binds tighter than Mod. BaseOffset 0, ChunkSize 128, RowCount 4, FromSector
                 ' 1000 gives 1000 \ 128 = 7, and 7 Mod 4 = 3.
                 Dim firstStripeWholeRowNo As Long = (item.FromSector - StripeSettings.BaseOffset) \ StripeSettings.ChunkSize Mod RowCount
@@ -224,7 +224,7 @@ Friend Module RaidRecovery
                 ' In the wrap case lastStripeWholeRowNo is at most RowCount - 1, so this test
                 ' always passes.
                 If lastStripeWholeRowNo <= firstStripeWholeRowNo + 1 Then
-                    AddPair(itemDisk, firstStripeWholeRowNo, itemStripe, lastStripeWholeRowNo)
+                    AddPair(fromDisk, firstStripeWholeRowNo, toDisk, lastStripeWholeRowNo)
                 End If
             Next
 
@@ -402,23 +402,23 @@ Friend Module RaidRecovery
         For disk As Integer = 0 To CInt(Configuration.DiskCount - 1)
             rowBuffers.Add(New List(Of Byte()))
         Next
-        Dim BytesToAnalyze As Long = (Configuration.CurrentRound + 1) * Configuration.SectorsPerRound
-        Dim statBytes As Long = Configuration.CurrentRound * Configuration.SectorsPerRound
-        Dim bytesPerRow As Long = activeArray.Rows * StripeSettings.ChunkSize
-        currentOffset = statBytes + bytesPerRow
-        ' This rounds to the first multiple of bytesPerRow above statBytes. Example: statBytes
-        ' 1000, bytesPerRow 300 gives 1300 - 100 = 1200, and statBytes 900 also gives 1200.
-        currentOffset -= currentOffset Mod bytesPerRow
-        While currentOffset + bytesPerRow < BytesToAnalyze
+        Dim roundEnd As Long = (Configuration.CurrentRound + 1) * Configuration.SectorsPerRound
+        Dim roundStart As Long = Configuration.CurrentRound * Configuration.SectorsPerRound
+        Dim periodSectors As Long = activeArray.Rows * StripeSettings.ChunkSize
+        currentOffset = roundStart + periodSectors
+        ' This rounds to the first multiple of periodSectors above roundStart. Example: roundStart
+        ' 1000, periodSectors 300 gives 1300 - 100 = 1200, and roundStart 900 also gives 1200.
+        currentOffset -= currentOffset Mod periodSectors
+        While currentOffset + periodSectors < roundEnd
             SyncLock WhatHasBeenDone
-                WhatHasBeenDone.ParityCalculations = (currentOffset - statBytes) / Configuration.SectorsPerRound
+                WhatHasBeenDone.ParityCalculations = (currentOffset - roundStart) / Configuration.SectorsPerRound
             End SyncLock
             ' Read data for all disks
             For i As Integer = 0 To CInt(Configuration.DiskCount - 1)
                 ReadDiskRows(i)
             Next
             analyze()
-            currentOffset += bytesPerRow
+            currentOffset += periodSectors
         End While
     End Sub
 

@@ -69,8 +69,8 @@ Public Class WindowTests
         Dim image As String = IO.Path.Combine(folder, "..", IO.Path.GetFileName(folder) & ".img")
         IO.File.WriteAllBytes(image, volume)
         Using window As MainWnd = StartWindow(folder), answers As New Dialogs
-            window.LoadFileAsStrip2(image & ".missing")
-            window.LoadFileAsStrip2(image)
+            window.LoadImageFile(image & ".missing")
+            window.LoadImageFile(image)
             Assert.StartsWith("Fehler beim Laden der Datei " & image & ".missing", answers.Messages.Single())
             window.BtnDisks.PerformButtonClick()
             Assert.Equal({"disk1.img", "disk2.img", IO.Path.GetFileName(image)}.OrderBy(Function(n) n), Listed(window).OrderBy(Function(n) n))
